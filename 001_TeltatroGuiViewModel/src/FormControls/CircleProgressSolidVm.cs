@@ -1,0 +1,28 @@
+using CoreWpf.Commands;
+using Teltatro.Gui.ViewModel.SkinsControls;
+
+namespace Teltatro.Gui.ViewModel.FormControls
+{
+    /// <summary>
+    /// Holds no state; subclasses only tell the solid and dotted progress styles apart by type.
+    /// </summary>
+    public abstract class CircleProgressVm
+    {
+
+        protected CircleProgressVm()
+        {
+        }
+    }
+
+    public sealed class CircleProgressSolidVm : CircleProgressVm
+    {
+        public CircleProgressSolidVm()
+        { }
+    }
+
+    public sealed class CircleProgressDottedVm : CircleProgressVm
+    {
+        public CircleProgressDottedVm()
+        { }
+    }
+}

@@ -1,0 +1,254 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Teltatro.Lingu.Lingu.Attributes
+
+''' <summary>Represents a translatable container control (Form, UserControl, TabPage, GroupBox, Panel).</summary>
+<CLSCompliant(True)>
+Friend Class TranslatableContainerControl : Inherits TranslatableBase
+
+
+    ''' <summary>The instance.</summary>
+    Private ReadOnly Instance As ContainerControl
+
+    ''' <summary>The root element namespace path.</summary>
+    Private ReadOnly RootNamespacePath As String
+
+
+    ''' <summary>Creates a new instance of a translatable container control.</summary>
+    ''' <param name="Key">The container key. (It is recommend to use the reference "myobject".GetHashCode as key parameter, in case of undispose.)</param>
+    ''' <param name="Instance">The container to translate.</param>
+    ''' <param name="OnLanguageAppying">The action applied before the language was changed.</param>
+    ''' <param name="OnLanguageChanged">The action applied after the language was changed.</param>
+    ''' <param name="Priority">The container application priority.</param>
+    Public Sub New(Key As Long, Instance As ContainerControl, OnLanguageAppying As Lingu.procOnLanguageApplication, OnLanguageChanged As Lingu.procOnLanguageApplication, Priority As Long)
+        MyBase.New(Key, OnLanguageAppying, OnLanguageChanged, Priority)
+        Me.Instance = Instance
+        ' Keys of all nested controls use this root type name, e.g. "MyApp.MainForm.btnOk", not
+        ' their parent's name, so control names must be unique within the root.
+        Me.RootNamespacePath = Me.Instance.GetType.ToString
+    End Sub
+
+    ''' <summary>Applies a new language.</summary>
+    ''' <param name="LanguageStringByKey">The language strings.</param>
+    ''' <param name="IgnoreDefaultValues">Don't apply default texts.</param>
+    ''' <returns>System.Exception if faulted; otherwise Nothing.</returns>
+    ''' <remarks>DO NOT CALL ME MANUALLY!!!</remarks>
+    Friend Overrides Function ApplyLanguage(LanguageStringByKey As IDictionary(Of String, String), IgnoreDefaultValues As Boolean) As Exception
+
+        Dim l As New List(Of Exception)
+        ' Byte.MaxValue (255) is the starting recursion budget for nested containers.
+        Dim r As Exception = TranslatableContainerControl.ApplyLanguage(DirectCast(Me.Instance, Control), DirectCast(Me.Instance, Control), RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, Byte.MaxValue)
+        If r IsNot Nothing Then l.Add(r)
+
+        'Eigenen Kram übersetzen...
+        r = TranslatableObject.ApplyLanguage(Me.Instance, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues)
+        If r IsNot Nothing Then l.Add(r)
+
+        'Ergebnis aufbereiten...
+        Select Case l.Count
+
+            Case 0
+                Return Nothing
+
+            Case 1
+                Return l(0)
+
+            Case Else
+                Return New MultiException(l)
+
+        End Select
+
+    End Function
+
+    ''' <summary>Applies a new language.</summary>
+    ''' <param name="Root">The Root Container control.</param>
+    ''' <param name="Container">The container control.</param>
+    ''' <param name="RootNamespacePath">The root namespace path.</param>
+    ''' <param name="LanguageStringByKey">The language strings.</param>
+    ''' <param name="IgnoreDefaultValues">Don't apply default texts.</param>
+    ''' <param name="TimeToLive">The nesting level depth.</param>
+    ''' <returns>System.Exception if faulted; otherwise Nothing.</returns>
+    ''' <remarks>DO NOT CALL ME MANUALLY!!!</remarks>
+    Friend Shared Overloads Function ApplyLanguage(Root As Control, Container As Control, RootNamespacePath As String, LanguageStringByKey As IDictionary(Of String, String), IgnoreDefaultValues As Boolean, TimeToLive As Integer) As Exception
+
+        Dim r, tx As Exception
+        Dim lst As New List(Of Exception)
+        Dim c As Control
+        Dim sk As String
+        Dim sl As String = Nothing
+        Dim e As Boolean
+        Dim tc As Boolean
+        Dim ct As Boolean
+        Dim ir As IList(Of Type)
+        Dim at As NotTranslatableAttribute
+
+        Try
+
+            ' Layout is suspended while texts change; the Finally resumes it even after an error.
+            Container.SuspendLayout()
+
+            ' Nothing means every control type is translated; otherwise only types in the list
+            ' exactly, not their subclasses.
+            ir = Lingu.ContainerControlInclusions
+
+            For i As Integer = 0 To Container.Controls.Count - 1
+
+                c = Container.Controls(i)
+                ct = True
+                e = True
+                tc = True
+
+                If ir IsNot Nothing AndAlso Not Lingu.ContainerControlInclusions.Contains(c.GetType) Then
+                    ct = False
+                End If
+
+                If ct Then
+
+                    ' A NotTranslatable attribute on the control's class excludes it; its
+                    ' TranslateChildren decides whether children are still visited.
+                    For Each a As Object In c.GetType.GetCustomAttributes(LinguAttribute.Type, True)
+                        at = TryCast(a, NotTranslatableAttribute)
+                        If at IsNot Nothing Then
+                            e = False
+                            tc = at.TranslateChildren
+                            Exit For
+                        End If
+                    Next
+
+                    If e Then
+                        ' A NotTranslatable field on the root can still exclude the control and
+                        ' override TranslateChildren.
+                        e = IsTranslatableByRoot(Root, c, tc)
+                    End If
+
+                    If e Then
+
+                        'Unique Key erzeugen...
+                        sk = String.Format("{0}.{1}", RootNamespacePath, c.Name)
+
+                        'Bestimmte Behandlung nach Controltyp...
+                        Select Case True
+
+                            Case TypeOf c Is DataGridView
+
+                                Dim d As DataGridView = DirectCast(c, DataGridView)
+                                Dim col As DataGridViewColumn
+
+                                For j As Integer = 0 To d.Columns.Count - 1
+
+                                    col = d.Columns(j)
+
+                                    ' The grid's own Text is left alone; each column header uses
+                                    ' key "Root.grid.column", e.g. "MyApp.MainForm.dgv.colName".
+                                    If LanguageStringByKey.TryGetValue(sk & "." & col.Name, sl) Then
+                                        col.HeaderText = sl
+                                    Else
+                                        lst.Add(New Exception(String.Format("No language string for: {0}", sk)))
+                                    End If
+
+                                Next
+
+                            ' A missing key is reported, the control keeps its current text and
+                            ' the loop goes on.
+                            Case Else
+
+                                'String anwenden...
+                                If LanguageStringByKey.TryGetValue(sk, sl) Then
+                                    'Matching language string found...
+                                    c.Text = sl
+                                Else
+                                    'No language string...
+                                    lst.Add(New Exception(String.Format("No language string for: {0}", sk)))
+                                End If
+
+                        End Select
+
+                    End If
+
+                Else
+                    ' Types left out by the inclusion list are not translated themselves, but
+                    ' their children are still visited unless a root field says otherwise.
+                    e = IsTranslatableByRoot(Root, c, tc)
+                End If
+
+                If e OrElse tc Then
+
+                    If TimeToLive > 0 Then
+                        ' The budget is decremented for every child descended into, and recursion
+                        ' stops once it reaches 0.
+                        TimeToLive -= 1
+                        tx = TranslatableContainerControl.ApplyLanguage(Root, c, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, TimeToLive)
+                        If tx IsNot Nothing Then lst.Add(tx)
+                    End If
+
+                End If
+
+            Next
+
+        Catch ex As Exception
+            ' An exception ends the walk of this container's remaining controls; it is collected,
+            ' not thrown.
+            lst.Add(ex)
+        Finally
+            Try
+                Container.ResumeLayout()
+            Catch
+                'Ignorieren, ist mitunter Graphic.FromHwnd...
+            End Try
+        End Try
+
+        Select Case lst.Count
+
+            Case 0
+                r = Nothing
+
+            Case 1
+                r = lst(0)
+
+            Case Else
+                r = New MultiException(lst)
+
+        End Select
+
+        Return r
+
+    End Function
+
+    ''' <summary>Checks against Root for Translatability.</summary>
+    ''' <param name="Root">The Root Control.</param>
+    ''' <param name="Control">The Control.</param>
+    ''' <param name="TranslateChildren">Values indicating, if childcontrols should were translated.</param>
+    ''' <returns>True/False.</returns>
+    Private Shared Function IsTranslatableByRoot(Root As Control, Control As Control, ByRef TranslateChildren As Boolean) As Boolean
+
+        'Vom Root zurückweisen lassen...
+        For Each fi As FieldInfo In Root.GetType.GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+
+            ' Matches a field named like the control or with a leading underscore, the backing
+            ' field VB creates for WithEvents variables. GetFields does not return private fields
+            ' declared in base classes.
+            If (fi.Name.StartsWith("_") AndAlso String.Equals(fi.Name.Substring(1), Control.Name)) _
+                OrElse String.Equals(fi.Name, Control.Name) Then 'Entsprechendes FeldAttribut herausziehen...
+
+                For Each a As Object In fi.GetCustomAttributes(LinguAttribute.Type, True)
+
+                    Dim at As NotTranslatableAttribute = TryCast(a, NotTranslatableAttribute)
+
+                    If at IsNot Nothing Then
+                        TranslateChildren = at.TranslateChildren
+                        ' The first NotTranslatable attribute decides; without one the result is
+                        ' True and TranslateChildren keeps its value.
+                        Return False
+                    End If
+
+                Next
+
+            End If
+
+        Next
+
+        Return True
+
+    End Function
+
+End Class
