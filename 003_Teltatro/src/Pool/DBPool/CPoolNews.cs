@@ -196,6 +196,11 @@ namespace Teltatro.Pool.DBPool
             return false;
         }
 
+        public bool CopyItem<T>(T item)
+        {
+            throw new NotImplementedException();
+        }
+
         #endregion Methods
     }
 }

@@ -26,6 +26,16 @@ namespace Teltatro.Pool.DBPool
             return false;
         }
 
+        public bool UpdateItem<T>(T item)
+        {
+            return false;
+        }
+
+        public bool CopyItem<T>(T item)
+        {
+            return false;
+        }
+
         public T GetItemById<T>(int id)
         {
             try
