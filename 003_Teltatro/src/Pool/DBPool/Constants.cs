@@ -7,14 +7,14 @@ namespace Teltatro.Pool.DBPool
     {
         #region 
         /// <summary>
-        /// These values match those set directly in DBHelper.InitConnection; changing them here
-        /// does not affect the connection used.
+        /// DBHelper.InitConnection builds the connection from these values; set them before the
+        /// first connection.
         /// </summary>
-        public const string GStr_DataSource = "db.example";
+        public static string GStr_DataSource = "db.example";
 
-        public const string GStr_UserID = "<user-id>";
-        public const string GStr_Password = "<password>";
-        public const string GStr_InitialCatalog = "<database>";
+        public static string GStr_UserID = "<user-id>";
+        public static string GStr_Password = "<password>";
+        public static string GStr_InitialCatalog = "<database>";
         #endregion
         /// <summary>
         /// Must be set before any CPoolUsers call, since every query reads its connection from

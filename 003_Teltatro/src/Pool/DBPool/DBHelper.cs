@@ -47,10 +47,10 @@ namespace Teltatro.Pool.DBPool
                 if (IsAvailableNetworkActive())
                 {
                     SqlConnectionStringBuilder connectionStringBuilder = new SqlConnectionStringBuilder();
-                    connectionStringBuilder.DataSource = "db.example";
-                    connectionStringBuilder.UserID = "<user-id>";
-                    connectionStringBuilder.Password = "<password>";
-                    connectionStringBuilder.InitialCatalog = "<database>";
+                    connectionStringBuilder.DataSource = Constants.GStr_DataSource;
+                    connectionStringBuilder.UserID = Constants.GStr_UserID;
+                    connectionStringBuilder.Password = Constants.GStr_Password;
+                    connectionStringBuilder.InitialCatalog = Constants.GStr_InitialCatalog;
                     _cnn = new SqlConnection(connectionStringBuilder.ConnectionString);
                     _cnn.Open();
                     // Open either succeeds or throws, so this check is a second guard on the state
