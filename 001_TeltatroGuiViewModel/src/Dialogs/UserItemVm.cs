@@ -54,7 +54,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             {
                 if (_SelectedItem.Photo != null)
                 {
-                    return Helpers.CImaging.CompressByImageAlg(_SelectedItem.Photo, _ImagingQuality);
+                    return Teltatro.Gui.Helpers.CImaging.CompressByImageAlg(_SelectedItem.Photo, _ImagingQuality);
                 }
                 return null;
             }

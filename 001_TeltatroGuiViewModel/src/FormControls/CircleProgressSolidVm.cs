@@ -1,5 +1,4 @@
 using CoreWpf.Commands;
-using Teltatro.Gui.ViewModel.SkinsControls;
 
 namespace Teltatro.Gui.ViewModel.FormControls
 {

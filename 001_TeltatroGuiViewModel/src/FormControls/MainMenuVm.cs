@@ -3,7 +3,6 @@ using CoreWpf.Commands;
 using Teltatro.Gui.ViewModel.Content;
 using Teltatro.Gui.ViewModel.Dialogs.MsgBoxs;
 using Teltatro.Gui.ViewModel.MsgBoxs;
-using Teltatro.Gui.ViewModel.SkinsControls;
 using Teltatro.Gui.ViewModel.Windows;
 using Teltatro.Gui.ViewModel.Dialogs.Settings;
 

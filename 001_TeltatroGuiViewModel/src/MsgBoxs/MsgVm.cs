@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Input;
 using CoreWpf.Commands;
-using Teltatro.Gui.ViewModel.SkinsControls;
 using Teltatro.Gui.ViewModel.Windows;
 
 namespace Teltatro.Gui.ViewModel.MsgBoxs

@@ -122,7 +122,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Logins
                         VisibleWrongLoginMessage = Visibility.Visible;
                         break;
                     default:
-                        if (loginResult > 1)
+                        if (loginResult > 0)
                         {
                             GDeclare.GWorkerLogined = new CPoolWorkers().GetItemById<Shared.CWorker>(loginResult);
                             Close();

@@ -1,8 +1,6 @@
 using CoreWpf.Commands;
 using Teltatro.Gui.ViewModel.Dialogs;
-using Teltatro.Gui.ViewModel.Models.DetailsVms;
 using Teltatro.Gui.ViewModel.NetTreeView.View;
-using Teltatro.Gui.ViewModel.UserControls.TaskBar.TaskBarItems;
 using Teltatro.Gui.ViewModel.Windows;
 using Teltatro.Pool.DBPool;
 

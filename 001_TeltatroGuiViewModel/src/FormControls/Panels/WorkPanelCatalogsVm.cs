@@ -5,7 +5,6 @@ using CoreWpf.Commands;
 using Teltatro.Gui.ViewModel.Dialogs;
 using Teltatro.Gui.ViewModel.MsgBoxs;
 using Teltatro.Gui.ViewModel.NetTreeView.View;
-using Teltatro.Gui.ViewModel.UserControls.TaskBar.TaskBarItems;
 using Teltatro.Gui.ViewModel.Windows;
 using Teltatro.Pool.DBPool;
 using Teltatro.Shared;

@@ -64,7 +64,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
         void ItemDeleteExecute(object obj)
         {
-
+            _ControlFileManagerVm?.ItemDeleteCommand.Execute(obj);
         }
 
         private DelegateCommand<object>?                        _mItemAddDir;
@@ -81,6 +81,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
         void ItemAddDirExecute(object obj)
         {
+            _ControlFileManagerVm?.SelectedNode?.RMenuDirAddCommand.Execute(obj);
         }
 
         private DelegateCommand<object>?                        _mItemAddFiles;
@@ -97,6 +98,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
         void ItemAddFilesExecute(object obj)
         {
+            _ControlFileManagerVm?.ItemAddCommand.Execute(obj);
         }
 
         private DelegateCommand<object>?                        _mItemEdit;
@@ -113,6 +115,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
         void ItemEditExecute(object obj)
         {
+            _ControlFileManagerVm?.ItemEditCommand.Execute(obj);
         }
 
         private DelegateCommand<object>?                        _mReloadView;

@@ -1,5 +1,5 @@
 using Teltatro.Gui.ViewModel.NetTreeView.View;
-using Teltatro.Pool.Globals.Declare;
+using static Teltatro.Pool.Globals.Declare;
 using Teltatro.Pool.Server;
 using Teltatro.Shared;
 
@@ -35,7 +35,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
             // The node must be a NodeMobileVm. Its network address selects the server node that is
             // queried.
             NodeMobileVm nodeR = (NodeMobileVm)node;
-            ServerExecuterCommand command = new ServerExecuterCommand(NodeType.ASIC);
+            ServerExecuterCommand command = new ServerExecuterCommand(NodeType.PanelRig);
             command.Compositer.NetworkAddress = nodeR.NetworkAddress;
 
             // The request carries one parameter, TYP with value GPU.

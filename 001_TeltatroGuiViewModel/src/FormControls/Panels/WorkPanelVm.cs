@@ -2,13 +2,10 @@ using System;
 using System.Windows.Input;
 using CoreWpf.Commands;
 using CoreWpf.Converters;
-using Gh61.WYSitor;
 using Teltatro.Gui.ViewModel.Dialogs;
-using Teltatro.Gui.ViewModel.Models.DetailsVms;
 using Teltatro.Gui.ViewModel.NetTreeView.View;
 using Teltatro.Gui.ViewModel.Services;
 using Teltatro.Gui.ViewModel.Windows;
-using Teltatro.Lingu.Localization;
 
 namespace Teltatro.Gui.ViewModel.FormControls.Panels
 {

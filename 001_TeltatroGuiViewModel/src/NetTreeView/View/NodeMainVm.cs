@@ -2,7 +2,6 @@ using System.Windows.Input;
 using CoreWpf.Commands;
 using CoreWpf.Converters;
 using Teltatro.Gui.ViewModel.FormControls;
-using Teltatro.Gui.ViewModel.SkinsControls;
 
 namespace Teltatro.Gui.ViewModel.NetTreeView.View
 {

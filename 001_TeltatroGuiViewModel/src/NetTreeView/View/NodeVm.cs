@@ -1,6 +1,5 @@
 using CoreWpf.Converters;
 using Teltatro.Gui.ViewModel.Content;
-using Teltatro.Gui.ViewModel.SkinsControls;
 using System;
 
 namespace Teltatro.Gui.ViewModel.NetTreeView.View

@@ -3,7 +3,6 @@ using System.Collections.ObjectModel;
 using System.Windows;
 using CoreWpf.Commands;
 using CoreWpf.Converters;
-using Teltatro.Gui.ViewModel.SkinsControls;
 
 namespace Teltatro.Gui.ViewModel.NetTreeView.View
 {

@@ -1,0 +1,11 @@
+namespace Teltatro.Gui.ViewModel.Dialogs.MsgBoxs
+{
+    /// <summary>
+    /// What WinInputTextVm asks for.
+    /// </summary>
+    public enum TypeMsgVm
+    {
+        RenameDirectory,
+        AddedDirectory
+    }
+}
