@@ -43,8 +43,10 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
                     InitJsonView();
                     if(sn != null) {
                         var path = sn.LocationParent;
-                        // If the parent path is not in the map either, the indexer throws
-                        // KeyNotFoundException.
+                        // A top-level folder's parent is empty, which maps to the root as in
+                        // CheckParentPath.
+                        if(path == string.Empty)
+                            path = "/";
                         if(_harch.ContainsKey(sn.Location)) {
                             OnSelectedNodeWork(sn);
                         } else {
@@ -176,6 +178,11 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         private void InitJsonView() {
             JsonTVNode root = new JsonTVNode("/");
             root.OnSelectedNode += OnSelectedNodeWork;
+            // The root stays: it refreshes and takes new folders and files, but is not renamed or
+            // removed.
+            root.EventMenuRefresh += OnEventMenuRefresh;
+            root.EventMenuDirAdd += OnEventMenuDirAdd;
+            root.EventMenuFilesAdd += OnEventMenuFilesAdd;
             root.Location = "/";
             _harch = new Dictionary<string, JsonTVNode>() { { "/", root } };
 
