@@ -141,6 +141,28 @@ namespace Teltatro.Tests
         }
 
         [Fact]
+        public void P6_NewsWithAClearedDateIsRefusedAndStillOpens()
+        {
+            var pool = new CPoolNews();
+            int id = Added<CNews>(pool, n => n.Id);
+            var news = pool.GetItemById<CNews>(id);
+            var errors = new List<Exception>();
+            EventHandler<Exception> onError = (s, e) => errors.Add(e);
+            Constants.G_DBPool.OnTryError += onError;
+            try
+            {
+                news.DateTo = null;
+                Assert.False(pool.UpdateItem(news));
+                Assert.Contains(errors, e => e is System.Data.SqlClient.SqlException);
+            }
+            finally { Constants.G_DBPool.OnTryError -= onError; }
+            var reopened = pool.GetItemById<CNews>(id);
+            Assert.Equal((news.DateFrom, news.DatePublic), (reopened.DateFrom, reopened.DatePublic));
+            Assert.NotNull(reopened.DateTo);
+            pool.DeleteItem(id);
+        }
+
+        [Fact]
         public void P7_CatalogsAndCheckProducts()
         {
             var pool = new CPoolCatalogs();

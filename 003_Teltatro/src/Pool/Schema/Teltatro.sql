@@ -1,5 +1,5 @@
 -- Teltatro database: the tables the pools in Pool/DBPool read and write, and the first rows a new
--- database needs.
+-- database needs. A column that a pool's reader casts without a DBNull check is NOT NULL.
 
 CREATE TABLE [dbo].[tblWorkers] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -23,11 +23,11 @@ CREATE TABLE [dbo].[tblWorkers] (
 
 CREATE TABLE [dbo].[tblUsers] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Login] nvarchar(100) NULL,
+    [Login] nvarchar(100) NOT NULL,
     [Email] nvarchar(100) NULL,
     [Phone] nvarchar(50) NULL,
     [Password] nvarchar(100) NULL,
-    [Name] nvarchar(100) NULL,
+    [Name] nvarchar(100) NOT NULL,
     [SurName] nvarchar(100) NULL,
     [BirthDate] nvarchar(50) NULL,
     [Photo] varbinary(max) NULL,
@@ -41,7 +41,7 @@ CREATE TABLE [dbo].[tblUsers] (
 CREATE TABLE [dbo].[tblFiles] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Location] nvarchar(200) NULL,
-    [Name] nvarchar(200) NULL,
+    [Name] nvarchar(200) NOT NULL,
     [Extension] nvarchar(20) NULL,
     [Data] varbinary(max) NULL,
     [IsDefault] bit NULL
@@ -49,13 +49,13 @@ CREATE TABLE [dbo].[tblFiles] (
 
 CREATE TABLE [dbo].[tblNews] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Caption] nvarchar(max) NULL,
+    [Caption] nvarchar(max) NOT NULL,
     [Overview] nvarchar(max) NULL,
     [Body] nvarchar(max) NULL,
     [CaptionImage] nvarchar(50) NULL,
-    [DateFrom] datetime NULL,
-    [DateTo] datetime NULL,
-    [DatePublic] datetime NULL,
+    [DateFrom] datetime NOT NULL,
+    [DateTo] datetime NOT NULL,
+    [DatePublic] datetime NOT NULL,
     [IsActive] bit NOT NULL DEFAULT 0
 );
 
@@ -63,7 +63,7 @@ CREATE TABLE [dbo].[tblNews] (
 CREATE TABLE [dbo].[tblCatalogs] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [IdGroup] int NOT NULL DEFAULT 1,
-    [Caption] nvarchar(200) NULL,
+    [Caption] nvarchar(200) NOT NULL,
     [Overview] nvarchar(max) NULL,
     [Body] nvarchar(max) NULL,
     [CaptionImage] nvarchar(50) NULL,
@@ -73,26 +73,26 @@ CREATE TABLE [dbo].[tblCatalogs] (
 
 CREATE TABLE [dbo].[tblCatalogsGroup] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Name] nvarchar(100) NULL,
+    [Name] nvarchar(100) NOT NULL,
     [Ordering] int NULL
 );
 
 CREATE TABLE [dbo].[tblBrands] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Name] nvarchar(100) NULL,
+    [Name] nvarchar(100) NOT NULL,
     [Images] nvarchar(max) NULL
 );
 
 CREATE TABLE [dbo].[tblProducts] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Name] nvarchar(200) NULL,
+    [Name] nvarchar(200) NOT NULL,
     [IdBrand] int NULL,
     [IdCatalog] int NULL
 );
 
 CREATE TABLE [dbo].[tblArticles] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ISBN] nvarchar(50) NULL,
+    [ISBN] nvarchar(50) NOT NULL,
     [IdProduct] int NULL
 );
 
@@ -108,7 +108,7 @@ CREATE TABLE [dbo].[tblSellings] (
 CREATE TABLE [dbo].[tblSellingState] (
     [Id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Text] nvarchar(50) NULL,
-    [Text_Ru] nvarchar(50) NULL
+    [Text_Ru] nvarchar(50) NOT NULL
 );
 
 -- Group 1 is the default every catalog falls back to.
@@ -120,6 +120,11 @@ INSERT INTO [dbo].[tblCatalogs] ([IdGroup], [Caption], [IsActive]) VALUES (1, N'
 INSERT INTO [dbo].[tblSellingState] ([Text], [Text_Ru]) VALUES (N'New', N'Новая');
 INSERT INTO [dbo].[tblSellingState] ([Text], [Text_Ru]) VALUES (N'Paid', N'Оплачена');
 INSERT INTO [dbo].[tblSellingState] ([Text], [Text_Ru]) VALUES (N'Shipped', N'Отправлена');
+
+-- The program lists brands but adds none; a product needs one.
+INSERT INTO [dbo].[tblBrands] ([Name]) VALUES (N'Samsung');
+INSERT INTO [dbo].[tblBrands] ([Name]) VALUES (N'Apple');
+INSERT INTO [dbo].[tblBrands] ([Name]) VALUES (N'Xiaomi');
 
 -- The first administrator, with every role.
 INSERT INTO [dbo].[tblWorkers] ([Name], [WinAppLogin], [WinAppPassword], [WinAppActiv], [RoleAdmin], [RoleMobile], [RoleSelling], [RoleFinance])
