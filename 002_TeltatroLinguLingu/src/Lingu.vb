@@ -93,11 +93,10 @@ Public Module Lingu
         End Get
         Set(value As ILinguSerializer)
             SyncLock LockObject
-                If Loader Is Nothing Then
-                    Loader = value
-                Else
+                If Loader IsNot Nothing Then
                     value.Languages = Loader.Languages
                 End If
+                Loader = value
             End SyncLock
         End Set
     End Property

@@ -111,6 +111,23 @@ Public Class LinguManagerTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CsvSerializerSetLaterLoadsAndApplies()
+        Lingu.GetCurrentLanguage() ' the manager and its built-in texts exist before the switch
+        Dim previous As ILinguSerializer = Lingu.Serializer
+        Dim x4 As New LinguLanguage("x4", "Test four"), s As New Sample, key As Long
+        Try
+            Lingu.Serializer = New LinguCsvSerializer
+            Assert.Null(Lingu.FromStream(x4, "Test", Ini("Key;Value" & vbLf & "TeltatroLinguLingu.Tests.Sample.Title;Titel")))
+            Lingu.Register(key, s, Nothing, Nothing)
+            Assert.Null(Lingu.ChangeLanguage(x4))
+            Assert.Equal("Titel", s.Title)
+        Finally
+            Lingu.Unregister(key)
+            Lingu.Serializer = previous
+        End Try
+    End Sub
+
     <Theory>
     <InlineData(0, "Ja", "Unwahr", "2 km")>
     <InlineData(1, "Yes", "False", "2 km")>
