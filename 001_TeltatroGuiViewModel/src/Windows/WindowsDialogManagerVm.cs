@@ -19,8 +19,6 @@ namespace Teltatro.Gui.ViewModel.Windows
             _mDialogContent.ParentWinContainer = this;
         }
 
-        public MsgVm DialogContent => _mDialogContent;
-
         /// <summary>
         /// Opens the window, titled by the model's TitleDialog and showing the model through its
         /// DataTemplate, and returns when it is closed.
