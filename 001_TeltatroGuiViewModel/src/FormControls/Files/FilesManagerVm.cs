@@ -290,7 +290,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         private void OnCloseAddedDirectory(object sender, object e) {
             var newDir = (sender as WinInputTextVm).MessageText;
             if (!string.IsNullOrEmpty(newDir)) {
-                _serviceFiles.AddedDirectory(SelectedNode.Location, newDir);
+                // The root "/" is handed on as empty, so a top-level folder is "/name".
+                _serviceFiles.AddedDirectory(SelectedNode.Location == "/" ? string.Empty : SelectedNode.Location, newDir);
                 ReloadView();
             }
         }
