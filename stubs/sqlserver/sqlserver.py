@@ -102,11 +102,18 @@ def substring(s, start, length):
     return s[max(start, 1) - 1:max(start + length - 1, 0)]
 
 
+def stuff(s, start, length, new):
+    if s is None or start is None or length is None or start < 1 or start > len(s) + 1 or length < 0:
+        return None
+    return s[:start - 1] + (new or '') + s[start - 1 + length:]
+
+
 def connect(path):
     new = not os.path.exists(path)
     db = sqlite3.connect(path, check_same_thread=False, isolation_level=None)
     db.create_function('LEN', 1, lambda s: None if s is None else len(str(s).rstrip(' ')))
     db.create_function('SUBSTRING', 3, substring)
+    db.create_function('STUFF', 4, stuff)
     db.create_function('GETDATE', 0, lambda: fmt_date(datetime.datetime.now()))
     if new:
         with open(SCHEMA, encoding='utf-8-sig') as f:

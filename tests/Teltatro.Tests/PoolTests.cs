@@ -106,6 +106,8 @@ namespace Teltatro.Tests
             var pool = new CPoolFiles();
             Assert.True(pool.AddedDirectory("/p5", "outer"));
             Assert.True(pool.AddedDirectory("/p5/outer", "inner"));
+            Assert.True(pool.AddedDirectory("/p5", "outer2"));
+            Assert.True(pool.AddNewItem(new CFile { Location = "/p5/outer2" }));
             Assert.True(pool.AddNewItem(new CFile { Location = "/p5/outer/inner" }));
             var file = pool.GetItemsWithLocation<CFile>("/p5/outer/inner").Single();
             file = pool.GetItemById<CFile>(file.Id);
@@ -121,7 +123,10 @@ namespace Teltatro.Tests
             Assert.Equal(4, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/p5/renamed")));
             Assert.True(pool.DeleteItem(file.Id));
             Assert.Single(pool.GetItemsWithLocation<CFile>("/p5/renamed/inner"));
+            Assert.True(pool.RenameDirectory("/p5/outer2", "renamed2"));
             Assert.True(pool.DeleteDirectory("/p5/renamed"));
+            Assert.Equal(2, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/p5")));
+            Assert.True(pool.DeleteDirectory("/p5/renamed2"));
             Assert.DoesNotContain(pool.GetItems<CFile>(), f => f.Location.StartsWith("/p5"));
         }
 
@@ -141,24 +146,15 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P6_NewsWithAClearedDateIsRefusedAndStillOpens()
+        public void P6_NewsWithAClearedDateIsSavedAndOpensWithoutIt()
         {
             var pool = new CPoolNews();
             int id = Added<CNews>(pool, n => n.Id);
             var news = pool.GetItemById<CNews>(id);
-            var errors = new List<Exception>();
-            EventHandler<Exception> onError = (s, e) => errors.Add(e);
-            Constants.G_DBPool.OnTryError += onError;
-            try
-            {
-                news.DateTo = null;
-                Assert.False(pool.UpdateItem(news));
-                Assert.Contains(errors, e => e is System.Data.SqlClient.SqlException);
-            }
-            finally { Constants.G_DBPool.OnTryError -= onError; }
+            news.DateTo = null;
+            Assert.True(pool.UpdateItem(news));
             var reopened = pool.GetItemById<CNews>(id);
-            Assert.Equal((news.DateFrom, news.DatePublic), (reopened.DateFrom, reopened.DatePublic));
-            Assert.NotNull(reopened.DateTo);
+            Assert.Equal((news.DateFrom, news.DatePublic, (DateTime?)null), (reopened.DateFrom, reopened.DatePublic, reopened.DateTo));
             pool.DeleteItem(id);
         }
 
@@ -241,7 +237,7 @@ namespace Teltatro.Tests
             int article = SqlServerFixture.Insert("tblArticles", "ISBN,IdProduct", "A-12", product);
             int id = SqlServerFixture.Insert("tblSellings", "IdUser,IdArticle,IdState,DateOfSale", user, article, 1, new DateTime(2024, 3, 4));
             var pool = new CPoolSellings();
-            Assert.Contains(pool.GetItems<CSelling>(), s => s.Id == id && s.TBL_User.Name == "Lena" && s.TBL_Article.ISBN == "A-12");
+            Assert.Contains(pool.GetItems<CSelling>(), s => s.Id == id && s.TBL_User.Name == "Lena" && s.TBL_Article.ISBN == "A-12" && s.TBL_Article.TBL_Product.Name == "Cap");
             var sale = pool.GetItemById<CSelling>(id);
             Assert.Equal(("Orlova", "+7 1", "Cap", "Nord", new DateTime(2024, 3, 4)),
                 (sale.TBL_User.SurName, sale.TBL_User.Phone, sale.TBL_Article.TBL_Product.Name, sale.TBL_Article.TBL_Brand.Name, DateTime.Parse(sale.DateOfSale)));

@@ -42,24 +42,24 @@ namespace Teltatro.Pool.DBPool
         /// </summary>
         const string spLocationsCounts = "SELECT DISTINCT [Location], count(*) AS Count FROM tblFiles WHERE Name <> '-=X=-' GROUP BY [Location]";
         /// <summary>
-        /// Prefix match, so every folder that begins with the location is deleted along with its
-        /// files, marker rows included.
+        /// Matches the folder and every folder below it (@pLocationSub is the location with a
+        /// trailing '/'), files and marker rows included; a sibling such as "a/b2" is kept.
         /// </summary>
-        const string spDeleteDirectory = "DELETE FROM tblFiles WHERE SUBSTRING(tblFiles.Location, 1, LEN(@pLocation))   = @pLocation";
+        const string spDeleteDirectory = "DELETE FROM tblFiles WHERE tblFiles.Location = @pLocation OR SUBSTRING(tblFiles.Location, 1, LEN(@pLocationSub)) = @pLocationSub";
         /// <summary>
-        /// Each matching location gets REPLACE of the old path with the new one. Example: "a/b"
+        /// Each matching location gets its leading old path replaced by the new one. Example: "a/b"
         /// renamed to "a/c" turns "a/b/x" into "a/c/x".
         /// </summary>
         const string spRenameDirectory = " DECLARE @Location NVARCHAR(200) " +
                                          " DECLARE @LocationNew NVARCHAR(200) " +
                                          " DECLARE location_cursor CURSOR FOR  " +
                                          " SELECT tblFiles.Location FROM tblFiles " +
-                                         " WHERE SUBSTRING ( tblFiles.Location, 1, LEN(@pLocation) ) = @pLocation " +
+                                         " WHERE tblFiles.Location = @pLocation OR SUBSTRING ( tblFiles.Location, 1, LEN(@pLocationSub) ) = @pLocationSub " +
                                          " OPEN location_cursor;  " +
                                          " FETCH NEXT FROM location_cursor INTO @Location;  " +
                                          " WHILE @@FETCH_STATUS = 0  " +
                                          " BEGIN     " +
-                                         " SET @LocationNew = REPLACE(@Location, @pLocation, @pLocationNew)" +    
+                                         " SET @LocationNew = STUFF(@Location, 1, LEN(@pLocation), @pLocationNew)" +    
                                          "     print @LocationNew " +
                                          " UPDATE [dbo].[tblFiles] SET [Location] = @LocationNew WHERE tblFiles.Location = @Location" +
                                          "     FETCH NEXT FROM location_cursor INTO @Location;  " +
@@ -114,7 +114,7 @@ namespace Teltatro.Pool.DBPool
             return false;
         }
         /// <summary>
-        /// Deletes every row whose Location starts with the given string.
+        /// Deletes every row whose Location is the given folder or lies below it.
         /// </summary>
         public bool DeleteDirectory(string location)
         {
@@ -122,6 +122,7 @@ namespace Teltatro.Pool.DBPool
             {
                 var command = new SqlCommand(spDeleteDirectory, Constants.G_DBPool.SQLConnection) { CommandType = CommandType.Text };
                 command.Parameters.Add("@pLocation", SqlDbType.NVarChar).Value = location;
+                command.Parameters.Add("@pLocationSub", SqlDbType.NVarChar).Value = location + "/";
                 command.ExecuteNonQuery();
                 return true;
             }
@@ -166,6 +167,7 @@ namespace Teltatro.Pool.DBPool
                 vv[vv.Length - 1] = newname;
                 var newlocation = string.Join("/", vv);
                 command.Parameters.Add("@pLocation", SqlDbType.NVarChar).Value = location;
+                command.Parameters.Add("@pLocationSub", SqlDbType.NVarChar).Value = location + "/";
                 command.Parameters.Add("@pLocationNew", SqlDbType.NVarChar).Value = newlocation;
                 command.ExecuteNonQuery();
                 return true;

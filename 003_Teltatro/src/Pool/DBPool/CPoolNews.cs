@@ -143,7 +143,7 @@ namespace Teltatro.Pool.DBPool
                 {
                     Id = (int)rdr["Id"],
                     IsActive = (bool)rdr["IsActive"],
-                    Caption = (string)rdr["Caption"],
+                    Caption = (string)(rdr["Caption"] == DBNull.Value ? null : rdr["Caption"]),
                     Body = (string)(rdr["Body"] == DBNull.Value ? null : rdr["Body"]),
                     CaptionImage = (string)(rdr["CaptionImage"] == DBNull.Value ? null : rdr["CaptionImage"]),
                 };
@@ -151,9 +151,9 @@ namespace Teltatro.Pool.DBPool
                 if (isItem)
                 {
                     news.Overview = (string)(rdr["Overview"] == DBNull.Value ? string.Empty: rdr["Overview"]);
-                    news.DateFrom = (DateTime)rdr["DateFrom"];
-                    news.DateTo = (DateTime)rdr["DateTo"];
-                    news.DatePublic = (DateTime)rdr["DatePublic"];
+                    news.DateFrom = (DateTime?)(rdr["DateFrom"] == DBNull.Value ? null : rdr["DateFrom"]);
+                    news.DateTo = (DateTime?)(rdr["DateTo"] == DBNull.Value ? null : rdr["DateTo"]);
+                    news.DatePublic = (DateTime?)(rdr["DatePublic"] == DBNull.Value ? null : rdr["DatePublic"]);
                 }
 
                 return news;

@@ -126,10 +126,10 @@ namespace Teltatro.Pool.DBPool
                 }
 
                 sale.TBL_Article.ISBN = (string)rdr["TArticles_ISBN"];
+                sale.TBL_Article.TBL_Product.Name = (string)rdr["TProducts_Name"];
 
                 if (isItem)
                 {
-                    sale.TBL_Article.TBL_Product.Name = (string)rdr["TProducts_Name"];
                     sale.TBL_Article.TBL_Brand.Name = (string)rdr["TBrands_Name"];
                     sale.TBL_Article.TBL_File.Data = rdr["TFiles_Data"] == DBNull.Value ? null : (byte[])rdr["TFiles_Data"];
                 }

@@ -53,9 +53,9 @@ CREATE TABLE [dbo].[tblNews] (
     [Overview] nvarchar(max) NULL,
     [Body] nvarchar(max) NULL,
     [CaptionImage] nvarchar(50) NULL,
-    [DateFrom] datetime NOT NULL,
-    [DateTo] datetime NOT NULL,
-    [DatePublic] datetime NOT NULL,
+    [DateFrom] datetime NULL,
+    [DateTo] datetime NULL,
+    [DatePublic] datetime NULL,
     [IsActive] bit NOT NULL DEFAULT 0
 );
 

@@ -68,8 +68,8 @@ namespace Teltatro.Pool.Server
         public string UrlComposite() 
         {
             var builder = new StringBuilder();
-            // m_params stays null until AddParameter is first called.
-            foreach (var pair in m_params) 
+            // m_params stays null until AddParameter is first called; then the query is just "?".
+            foreach (var pair in m_params ?? new Dictionary<string, string>()) 
             {
                 if (builder.Length > 0)
                     builder.Append('&');
