@@ -33,10 +33,9 @@ Public Module Lingu
                             ByVal OnLanguageApplied As procOnLanguageApplication, _
                             Optional ByVal Priority As Long = 1000 _
                             ) As Exception
-        ' Always passes True for IgnoreDefaultValues, so a member whose key is missing shows a
-        ' "<KEY>" placeholder instead of its default text. Before any language is loaded, this
-        ' holds for every translatable member.
-        Return GetManager().Register(Key, Instance, OnLanguageAppying, OnLanguageApplied, True, Priority)
+        ' Passes DefaultIgnoreDefaultValues, so a member whose key is missing shows its default
+        ' text. Before any language is loaded, this holds for every translatable member.
+        Return GetManager().Register(Key, Instance, OnLanguageAppying, OnLanguageApplied, DefaultIgnoreDefaultValues, Priority)
     End Function
     Public Function Unregister(ByVal Key As Long) As Exception
         Return GetManager().Unregister(Key)

@@ -137,9 +137,9 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
                     While fes.MoveNext
 
                         s = fes.Current.Value.Value
-                        ' Only CR LF pairs become the tag; FromStream turns every tag back into CR
-                        ' LF.
-                        s = s.Replace(vbCrLf, LineBreakTag)
+                        ' CR LF pairs, then lone LF or CR, become the tag; FromStream turns every tag
+                        ' back into CR LF.
+                        s = s.Replace(vbCrLf, LineBreakTag).Replace(vbLf, LineBreakTag).Replace(vbCr, LineBreakTag)
 
                         ' fbFirst is already False here, so every entry starts on a new line below
                         ' its header.

@@ -50,7 +50,9 @@ Friend NotInheritable Class LinguManager
                 Result.add(Returns)
             End If
 
-            Returns = Translatable.ApplyLanguage(Me.LanguageStringByKey, IgnoreDefaultValues)
+            SyncLock Me.LockObject
+                Returns = Translatable.ApplyLanguage(Me.LanguageStringByKey, IgnoreDefaultValues)
+            End SyncLock
             If (Returns IsNot Nothing) Then
                 Result.Add(Returns)
             End If
@@ -136,9 +138,9 @@ Friend NotInheritable Class LinguManager
             Return New ArgumentNullException("LanguageStringByKey")
         End If
 
-        Me.LanguageStringByKey.Clear()
-        If (LanguageStringByKey.Count > 0) Then
-            SyncLock Me.LockObject
+        SyncLock Me.LockObject
+            Me.LanguageStringByKey.Clear()
+            If (LanguageStringByKey.Count > 0) Then
                 Dim LanguageStringEnum As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = LanguageStringByKey.GetEnumerator()
                 LanguageStringEnum.Reset()
                 Do While LanguageStringEnum.MoveNext()
@@ -150,8 +152,8 @@ Friend NotInheritable Class LinguManager
                 Loop
                 LanguageStringEnum.Dispose()
                 LanguageStringEnum = Nothing
-            End SyncLock
-        End If
+            End If
+        End SyncLock
         ' The language is recorded even if applying it fails for some instances.
         Me.CurrentLanguage = Language
         Return ApplyLanguage(Language, IgnoreDefaultValues)
@@ -182,8 +184,8 @@ Friend NotInheritable Class LinguManager
 
                     Result = TranslatableEnumerator.Current.ApplyLanguage(Me.LanguageStringByKey, IgnoreDefaultValues)
                     If (Result IsNot Nothing) Then
-                        ' A disposed target is dropped from the list and gets no Applied signal.
-                        ' Its error is still reported.
+                        ' A disposed target is dropped from the list and the key map and gets no
+                        ' Applied signal. Its error is still reported.
                         If (TypeOf Result Is System.ObjectDisposedException) Then
                             UnregisteredInstances.Add(TranslatableEnumerator.Current)
                             DoContinue = False
@@ -209,6 +211,7 @@ Friend NotInheritable Class LinguManager
                     Dim URIEnumerator As List(Of TranslatableBase).Enumerator = UnregisteredInstances.GetEnumerator
                     Do While URIEnumerator.MoveNext()
                         Me.RegisteredInstances.Remove(URIEnumerator.Current)
+                        Me.RegistedInstanceByKey.Remove(URIEnumerator.Current.Key)
                     Loop
                     URIEnumerator.Dispose()
                     URIEnumerator = Nothing

@@ -101,7 +101,7 @@ Friend MustInherit Class TranslatableBase
     Friend MustOverride Function ApplyLanguage(ByVal LanguageStringByKey As IDictionary(Of String, String), ByVal IgnoreDefaultValues As Boolean) As Exception
 
 #Region "Fields"
-    Private ReadOnly Key As Long
+    Friend ReadOnly Key As Long
     Private ReadOnly OnLanguageApplying As Lingu.procOnLanguageApplication
     Private ReadOnly OnLanguageApplied As Lingu.procOnLanguageApplication
     Private ReadOnly Priority As Long

@@ -143,7 +143,7 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
                                     If LanguageStringByKey.TryGetValue(sk & "." & col.Name, sl) Then
                                         col.HeaderText = sl
                                     Else
-                                        lst.Add(New Exception(String.Format("No language string for: {0}", sk)))
+                                        lst.Add(New Exception(String.Format("No language string for: {0}", sk & "." & col.Name)))
                                     End If
 
                                 Next
@@ -174,10 +174,9 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
                 If e OrElse tc Then
 
                     If TimeToLive > 0 Then
-                        ' The budget is decremented for every child descended into, and recursion
-                        ' stops once it reaches 0.
-                        TimeToLive -= 1
-                        tx = TranslatableContainerControl.ApplyLanguage(Root, c, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, TimeToLive)
+                        ' Each child gets the budget less one, so siblings do not share it, and
+                        ' recursion stops once it reaches 0.
+                        tx = TranslatableContainerControl.ApplyLanguage(Root, c, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, TimeToLive - 1)
                         If tx IsNot Nothing Then lst.Add(tx)
                     End If
 

@@ -126,6 +126,7 @@ Friend Class TranslatableObject
                                 TypeProperty.SetValue(Instance, TranslatableAttribute.DefaultText, Nothing)
                             Else
                                 TypeProperty.SetValue(Instance, String.Format("<{0}>", Key.ToUpper), Nothing)
+                                Result.Add(New Exception(String.Format("No language string for: {0}", Key)))
                             End If
                         Catch ex As Exception
                             Result.Add(ex)

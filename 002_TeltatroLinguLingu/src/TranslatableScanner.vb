@@ -49,12 +49,16 @@ Public Module TranslatableScanner
 
             ' Load referenced Assemblies.
             Dim LoadedAssemblies As New SortedDictionary(Of String, Assembly)(StringComparer.InvariantCultureIgnoreCase)
-            ' The resolve handler is attached only while references are loaded. It resolves by
-            ' public key token against assemblies already in the domain.
+            ' The resolve handler is attached only while references are loaded, and removed in
+            ' Finally even when a load throws. It resolves by name and public key token against
+            ' assemblies already in the domain.
             AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf OnResolve
-            LoadedAssemblies.Add(RootAssembly.FullName, RootAssembly)
-            LoadReferencedAssemblies(RootAssembly, LoadedAssemblies)
-            RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf OnResolve
+            Try
+                LoadedAssemblies.Add(RootAssembly.FullName, RootAssembly)
+                LoadReferencedAssemblies(RootAssembly, LoadedAssemblies)
+            Finally
+                RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf OnResolve
+            End Try
 
             Dim LoadedAssemblyEntry As KeyValuePair(Of String, Assembly)
 
@@ -64,12 +68,15 @@ Public Module TranslatableScanner
                 ' StartsWith is case-sensitive. All assemblies are still loaded, so their
                 ' references can resolve.
                 If LoadedAssemblyEntry.Key.StartsWith("DH") Then
-                    ScanAssembly(LoadedAssemblyEntry.Value, "*", LanguageStringByKey, Lingu.ContainerControlInclusions)
+                    ex = ScanAssembly(LoadedAssemblyEntry.Value, "*", LanguageStringByKey, Lingu.ContainerControlInclusions)
+                    If ex IsNot Nothing Then
+                        ReturnValue.AppendLine(ex.ToString())
+                    End If
                 End If
             Next
 
             ' Assembly Strings by Name.
-            ex = MatchDictionaryByKey(LanguageStringByKey, Lingu.GetLanguages()(0).Strings, Matched, Unmatched, False)
+            ex = MatchDictionaryByKey(LanguageStringByKey, ReferenceLanguage.Strings, Matched, Unmatched, False)
 
             ReturnValue.AppendLine("Untranslated Strings in Assemblies")
             If ex IsNot Nothing Then
@@ -89,7 +96,7 @@ Public Module TranslatableScanner
 
 
             'Language Strings by Name. Inverted on purpose.
-            ex = MatchDictionaryByKey(Lingu.GetLanguages()(0).Strings, LanguageStringByKey, Matched, Unmatched, False)
+            ex = MatchDictionaryByKey(ReferenceLanguage.Strings, LanguageStringByKey, Matched, Unmatched, False)
 
             ReturnValue.AppendLine("")
             ReturnValue.AppendLine("")
@@ -196,9 +203,7 @@ Public Module TranslatableScanner
 
             ReturnValue.AppendLine("")
             ReturnValue.AppendLine("")
-            ' This counts the first language returned by GetLanguages, which need not be
-            ' ReferenceLanguage.
-            ReturnValue.AppendLine("Language Strings: " & Lingu.GetLanguages()(0).Strings.Count.ToString("N0"))
+            ReturnValue.AppendLine("Language Strings: " & ReferenceLanguage.Strings.Count.ToString("N0"))
             ReturnValue.AppendLine("Translatables: " & ExpectedGroupTranslatables.Count.ToString("N0"))
             ReturnValue.AppendLine("Total Possible Problems: " & PossibileProblemsTotal.ToString("N0"))
             ReturnValue.AppendLine("Total Problems: " & OrphanedStringsTotal.ToString("N0"))
@@ -348,9 +353,9 @@ Public Module TranslatableScanner
             Try
                 AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf OnResolve
 
-                ' LoadFrom resolves a relative file name against the process's current
-                ' directory.
-                Dim ex As Exception = ScanAssembly(System.Reflection.Assembly.LoadFrom(AssemblyFilename), Group, LanguageStringByKey, ContainerControlInclusions)
+                ' A relative file name is taken from WorkingDirectory when one is given; else
+                ' LoadFrom resolves it against the process's current directory.
+                Dim ex As Exception = ScanAssembly(System.Reflection.Assembly.LoadFrom(If(String.IsNullOrEmpty(WorkingDirectory), AssemblyFilename, IO.Path.Combine(WorkingDirectory, AssemblyFilename))), Group, LanguageStringByKey, ContainerControlInclusions)
 
                 If ex IsNot Nothing Then
                     Exceptions.Add(ex)
@@ -372,9 +377,11 @@ Public Module TranslatableScanner
         Dim ReturnValue As Exception = Nothing
 
         For Each AssemblyType As Type In Assembly.GetTypes()
-            ' Types whose name contains "MyForms" are never scanned.
+            ' Types whose name contains "MyForms" are never scanned. The last failing type's
+            ' error is returned.
             If Not AssemblyType.Name.Contains("MyForms") Then
-                ReturnValue = GetTranslatables(AssemblyType, Group, AssemblyType.Namespace, LanguageStringByKey, ContainerControlInclusions)
+                Dim ex As Exception = GetTranslatables(AssemblyType, Group, AssemblyType.Namespace, LanguageStringByKey, ContainerControlInclusions)
+                If ex IsNot Nothing Then ReturnValue = ex
             End If
         Next
 
@@ -510,14 +517,14 @@ Public Module TranslatableScanner
             Return Nothing
         End If
 
-        Return ResolveKnownAssembly(GetPublicToken(e))
+        Return ResolveKnownAssembly(GetPublicToken(e), New AssemblyName(e.Name).Name)
     End Function
 
-    Private Function ResolveKnownAssembly(ByVal PublicToken As String) As Assembly
+    Private Function ResolveKnownAssembly(ByVal PublicToken As String, ByVal Name As String) As Assembly
         Dim Assy As Assembly = Nothing
 
         For Index As Int32 = 0 To AppDomain.CurrentDomain.GetAssemblies().Count - 1
-            Assy = GetNonSatteliteAssembly(Index, PublicToken)
+            Assy = GetNonSatteliteAssembly(Index, PublicToken, Name)
             If Assy IsNot Nothing Then
                 Return Assy
             End If
@@ -526,13 +533,12 @@ Public Module TranslatableScanner
         Return Assy
     End Function
 
-    Private Function GetNonSatteliteAssembly(ByVal Index As Int32, ByVal PublicToken As String) As Assembly
+    Private Function GetNonSatteliteAssembly(ByVal Index As Int32, ByVal PublicToken As String, ByVal Name As String) As Assembly
         Dim Assy As Assembly
         Assy = AppDomain.CurrentDomain.GetAssemblies()(Index)
-        ' Any loaded assembly whose full name contains the requested token matches, so
-        ' assemblies signed with the same key stand in for each other and the first one in
-        ' load order is returned.
-        If Assy.FullName.Contains(PublicToken) Then
+        ' A loaded assembly of the requested name whose full name contains the requested token
+        ' matches, whatever its version; an unsigned request (no token) matches none.
+        If PublicToken IsNot Nothing AndAlso String.Equals(Assy.GetName().Name, Name, StringComparison.OrdinalIgnoreCase) AndAlso Assy.FullName.Contains(PublicToken) Then
             Return Assy
         End If
         Return Nothing

@@ -71,9 +71,8 @@ Public Class LinguManagerTests
         Dim x1 As New LinguLanguage("x1", "Test one")
         Assert.Null(Lingu.FromStream(x1, "Test", Ini("[TeltatroLinguLingu.Tests.Sample]" & vbLf & "Title=Eins<br>Zwei" & vbLf & "Caption=Kopf")))
         Dim s As New Sample, key As Long, applying As New List(Of LinguLanguage), applied As New List(Of LinguLanguage)
-        Assert.NotNull(Lingu.Register(key, s, AddressOf applying.Add, AddressOf applied.Add))
-        Assert.Equal("<TELTATROLINGULINGU.TESTS.SAMPLE.MISSING>", s.Missing)
-        Assert.Equal("<TELTATROLINGULINGU.TESTS.SAMPLE.CAPTION>", s.Caption)
+        Assert.Null(Lingu.Register(key, s, AddressOf applying.Add, AddressOf applied.Add))
+        Assert.Equal({"Default missing", "Default caption"}, {s.Missing, s.Caption})
 
         Assert.Null(Lingu.ChangeLanguage(x1, False))
         Assert.Equal({"Eins" & vbCrLf & "Zwei", "Kopf", "Default missing"}, {s.Title, s.Caption, s.Missing})
@@ -129,14 +128,14 @@ Public Class LinguManagerTests
     End Sub
 
     <Theory>
-    <InlineData(0, "Ja", "Unwahr", "2 km")>
-    <InlineData(1, "Yes", "False", "2 km")>
-    <InlineData(2, "Да", "Ложь", "2 км")>
-    Public Sub BuiltInTextsFromResources(Index As Integer, Yes As String, [False] As String, Km As String)
+    <InlineData(0, "Ja", "Unwahr", "2 km", "5 1/100s")>
+    <InlineData(1, "Yes", "False", "2 km", "5 1/100s")>
+    <InlineData(2, "Да", "Ложь", "2 км", "5 1/100с")>
+    Public Sub BuiltInTextsFromResources(Index As Integer, Yes As String, [False] As String, Km As String, Cs As String)
         Dim c As CommonTexts = CommonTexts.Instance, u As UnitTexts = UnitTexts.Instance
         ' IgnoreDefaultValues True: any key the resources lack is reported.
         Assert.Null(Lingu.ChangeLanguage({[Const].LanguageDeDe, [Const].LanguageEnGb, [Const].LanguageRuRu}(Index), True))
-        Assert.Equal({Yes, [False], Km}, {c.Yes, c.False, String.Format(u.Kilometers, 2)})
+        Assert.Equal({Yes, [False], Km, Cs}, {c.Yes, c.False, String.Format(u.Kilometers, 2), String.Format(u.Centiseconds, 5)})
     End Sub
 
     <Fact>
@@ -163,6 +162,11 @@ Public Class LinguManagerTests
 
         Assert.Equal("b77a5c561934e089", ExtractPublicKeyTokenByAssemblyFullName(GetType(Form).Assembly.FullName))
         Assert.Null(ExtractPublicKeyTokenByAssemblyFullName("Any, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null"))
+        ' The resolver takes a loaded assembly of the requested name and token, whatever its version.
+        Dim resolve = Function(Name As String) GetType(TranslatableScanner).GetMethod("OnResolve", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Nothing, New ResolveEventArgs(Name)})
+        Assert.Same(GetType(Form).Assembly, resolve("System.Windows.Forms, Version=1.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089"))
+        Assert.Null(resolve("Other, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089"))
+        Assert.Null(resolve("Any, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null"))
 
         Dim suspects As IList(Of LinguLanguage) = Nothing
         Dim report As String = TestAssemblyFull([Const].LanguageDeDe, ".", GetType(Sample).Assembly, True, suspects)

@@ -43,9 +43,9 @@ Public NotInheritable Class UnitTexts
                   "{0} ms")>
     Public Milliseconds As String
 
-    ''' <summary>{0} 1/10s.</summary>
+    ''' <summary>{0} 1/100s.</summary>
     <Translatable("Centiseconds",
-                  "{0} 1/10s")>
+                  "{0} 1/100s")>
     Public Centiseconds As String
 
     ''' <summary>{0} s.</summary>
