@@ -6,6 +6,7 @@ using System.Drawing;
 using System.Net;
 using System.Reflection;
 using System.Threading.Tasks;
+using System.Windows;
 using System.Xml;
 
 namespace AutoUpdaterDotNET
@@ -19,7 +20,7 @@ namespace AutoUpdaterDotNET
 
     public static class AutoUpdater
     {
-        public static object Owner { get; private set; }
+        public static Window Owner { get; private set; }
         public static bool TopMost { get; set; }
         public static Bitmap Icon { get; set; }
         public static bool ShowSkipButton { get; set; } = true;
@@ -27,7 +28,7 @@ namespace AutoUpdaterDotNET
         public static Mode UpdateMode { get; set; }
         public static string ExecutablePath { get; set; }
 
-        public static void SetOwner(object owner)
+        public static void SetOwner(Window owner)
         {
             Owner = owner;
         }

@@ -68,6 +68,24 @@ namespace Teltatro.Tests
         }
 
         [Theory]
+        [InlineData(typeof(WorkPanelNewsVm))]
+        [InlineData(typeof(WorkPanelCatalogsVm))]
+        [InlineData(typeof(WorkPanelArticlesVm))]
+        [InlineData(typeof(WorkPanelProductsVm))]
+        [InlineData(typeof(WorkPanelSellingsVm))]
+        [InlineData(typeof(WorkPanelSolarStaffVm))]
+        [InlineData(typeof(WorkPanelUsersVm))]
+        [InlineData(typeof(WorkPanelWorkersVm))]
+        public void G4_ReselectingANodeReloadsItsKeptPanelInTheView(Type type)
+        {
+            var panel = (WorkPanelVm)Activator.CreateInstance(type, Main().WorkManagement);
+            var changed = new List<string>();
+            panel.PropertyChanged += (s, e) => changed.Add(e.PropertyName);
+            panel.ViewContentInitialize(null);
+            Assert.Equal(new[] { "ListItems", "SelectedItem" }, changed);
+        }
+
+        [Theory]
         [InlineData(typeof(WorkPanelWorkersVm), "WorkerAddCommand")]
         [InlineData(typeof(WorkPanelNewsVm), "ItemAddCommand")]
         [InlineData(typeof(WorkPanelCatalogsVm), "ItemAddCommand")]

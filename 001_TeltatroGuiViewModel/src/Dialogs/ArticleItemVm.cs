@@ -150,9 +150,9 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             if (ChekcPlausie())
             {
                 // Only the product link and the fields bound to SelectedArticle are saved. The
-                // brand is shown but never written back. With no product selected this line
-                // throws.
-                SelectedArticle.IdProduct = _selectedProduct.Id;
+                // brand is shown but never written back. With no product selected the stored
+                // product link is kept.
+                SelectedArticle.IdProduct = _selectedProduct?.Id ?? SelectedArticle.IdProduct;
                 if (_serviceArticles.UpdateItem<CArticle>(SelectedArticle))
                 {
                     OnCloseWithOk?.Invoke(this, SelectedArticle);

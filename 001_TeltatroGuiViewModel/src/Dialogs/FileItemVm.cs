@@ -123,6 +123,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
         /// </summary>
         private void OkExecute(object obj) {
             if(CheckPlausie()) {
+                var data = SelectedItem.Data;
                 SelectedItem.Data = SelectedItemImageCompress;
                 // Backslashes become forward slashes and a leading "/" is forced, e.g. "img\\a"
                 // becomes "/img/a", matching the "/"-rooted keys of the manager's folder tree.
@@ -131,11 +132,12 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
                     SelectedItem.Location = "/" + SelectedItem.Location;
 
                 // The dialog closes and reports the item only when the update succeeds; on failure
-                // it stays open with the edits.
+                // it stays open with the edits and the original data.
                 if(_serviceFiles.UpdateItem(SelectedItem)) {
                     OnCloseWithOk?.Invoke(this, SelectedItem);
                     Close();
-                }
+                } else
+                    SelectedItem.Data = data;
             }
 
         }
@@ -213,7 +215,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
                 FileInfo fi = new FileInfo(path);
                 CFile file = new CFile {
                     Id = SelectedItem.Id,
-                    Name = string.IsNullOrEmpty(fi.Extension) ? fi.Name : fi.Name.Replace(fi.Extension, string.Empty),
+                    Name = string.IsNullOrEmpty(fi.Extension) ? fi.Name : Path.GetFileNameWithoutExtension(fi.Name),
                     Extension = fi.Extension,
                     Data = File.ReadAllBytes(path),
                     Location = SelectedItem.Location

@@ -138,12 +138,11 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            // If no brand or catalog was matched or picked, the two assignments below fail with
-            // null, because only the name is validated.
+            // If no brand or catalog was matched or picked, the stored one is kept.
             if (ChekcPlausie())
             {
-                SelectedItem.IdBrand = SelectedBrand.Id;
-                SelectedItem.IdCatalog = SelectedCatalog.Id;
+                SelectedItem.IdBrand = SelectedBrand?.Id ?? SelectedItem.IdBrand;
+                SelectedItem.IdCatalog = SelectedCatalog?.Id ?? SelectedItem.IdCatalog;
                 // The dialog closes and raises OnCloseWithOk only when the update reports success.
                 // Otherwise it stays open with the edits kept.
                 if (_serviceProduct.UpdateItem<CProduct>(SelectedItem))

@@ -129,14 +129,17 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         {
             if (ChekcPlausie())
             {
-                // The compressed bytes replace the original photo, so every save compresses the
-                // photo again from the already compressed version.
+                // The compressed bytes are saved; if the update fails, the original photo is put
+                // back, so a retry compresses it and not the copy.
+                var photo = SelectedItem.Photo;
                 SelectedItem.Photo = SelectedItemImageCompress;
                 if (_serviceUsers.UpdateItem<CUser>(SelectedItem))
                 {
                     OnCloseWithOk?.Invoke(this, SelectedItem);
                     Close();
                 }
+                else
+                    SelectedItem.Photo = photo;
             }
         }
 

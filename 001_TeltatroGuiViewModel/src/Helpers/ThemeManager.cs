@@ -51,7 +51,7 @@ namespace Teltatro.Gui.ViewModel.Helpers
 
         /// <summary>
         /// Merges into winResource in order; an unknown resource name is skipped, so a wrong theme
-        /// name still loads the shared dictionaries.
+        /// name still loads the shared dictionaries. No theme means the default skin.
         /// </summary>
         public static void ChangeTheme(ResourceDictionary winResource, string theme = null)
         {
@@ -63,9 +63,8 @@ namespace Teltatro.Gui.ViewModel.Helpers
                 }
                 catch (Exception ex)
                 {
-                    theme = ThemeManager.MThemeCode;
                 }
-
+                theme = ThemeManager.MThemeCode;
             }
             foreach (var resource in GetThemesResources(theme))
             {
@@ -112,8 +111,8 @@ namespace Teltatro.Gui.ViewModel.Helpers
 
             if (themChanged)
             {
-                // Merges into a fresh dictionary that is not attached to any element.
-                ResourceDictionary winResource = new ResourceDictionary();
+                // Merges into the element's own resources.
+                ResourceDictionary winResource = (d as FrameworkElement)?.Resources ?? new ResourceDictionary();
                 ThemeManager.ChangeTheme(winResource, e.NewValue.ToString());
 
             }

@@ -34,8 +34,8 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Progress
         public PupUpProgressVm()
         {
             ProgressCircleViewModel = new CircleProgressSolidVm();
-            TextProgressMax = 0;
-            TextProgressValue = 100;
+            TextProgressMax = 100;
+            TextProgressValue = 0;
             TextProgressVisibility = Visibility.Visible;
             TextProgress = string.Empty;
             TextProgressText = string.Empty;

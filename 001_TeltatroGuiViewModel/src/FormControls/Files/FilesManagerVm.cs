@@ -44,11 +44,11 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
                     if(sn != null) {
                         var path = sn.LocationParent;
                         // A top-level folder's parent is empty, which maps to the root as in
-                        // CheckParentPath.
-                        if(path == string.Empty)
+                        // CheckParentPath; so does a parent that is gone from the rebuilt tree.
+                        if(path == string.Empty || !_harch.ContainsKey(path))
                             path = "/";
                         if(_harch.ContainsKey(sn.Location)) {
-                            OnSelectedNodeWork(sn);
+                            OnSelectedNodeWork(_harch[sn.Location]);
                         } else {
                             OnSelectedNodeWork(_harch[path]);
                         }
@@ -261,16 +261,20 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
 
         /// <summary>
         /// Selecting a node loads only the files at exactly that location and preselects the first
-        /// one, or none if the folder is empty.
+        /// one, or none if the folder is empty (the setter leaves a null in place, so the old
+        /// selection is cleared here).
         /// </summary>
         private void OnSelectedNodeWork(NodeVm node) {
             SelectedNode = node as JsonTVNode;
             ListItemsWithPath = _serviceFiles.GetItemsWithLocation<CFile>(SelectedNode.Location);
 
+            _SelectedItem = null;
+            SelectedFileLenght = string.Empty;
+            SelectedFileWarning = Visibility.Hidden;
             SelectedItem = ListItemsWithPath.FirstOrDefault();
 
             if (SelectedItem is not null) 
-                SelectedItem.IsSelected = true;
+                ListItemsWithPath[0].IsSelected = true;
         }
 
 
@@ -281,6 +285,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         }
 
         private void OnEventMenuDirAdd(object sender, object e) {
+            // The menu's node becomes the selected one, which the new folder goes under.
+            OnSelectedNodeWork(sender as JsonTVNode);
             WinInputTextVm WinInput = new WinInputTextVm(TypeMsgVm.AddedDirectory);
             var wdm = new WindowsDialogManagerVm(WinInput);
             WinInput.OnCloseWithOk += OnCloseAddedDirectory;
@@ -326,6 +332,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
 
         private void OnEventMenuDirRename(object sender, object e) {
             JsonTVNode node = sender as JsonTVNode;
+            OnSelectedNodeWork(node);
             WinInputTextVm WinInput = new WinInputTextVm(TypeMsgVm.RenameDirectory);
             var wdm = new WindowsDialogManagerVm(WinInput);
             WinInput.OnCloseWithOk += OnCloseRenameDirectory;
@@ -334,8 +341,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         }
 
         /// <summary>
-        /// Renames SelectedNode, not the node the menu was opened on; the two match only when that
-        /// node is selected.
+        /// Renames SelectedNode, which the rename menu made the node it was opened on.
         /// </summary>
         private void OnCloseRenameDirectory(object sender, object e) {
             var newDir = (sender as WinInputTextVm).MessageText;
@@ -346,6 +352,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         }
 
         private void OnEventMenuFilesAdd(object sender, object e) {
+            OnSelectedNodeWork(sender as JsonTVNode);
             ItemAddCommand.Execute(null);
             SelectedNodeRefreshText();
         }

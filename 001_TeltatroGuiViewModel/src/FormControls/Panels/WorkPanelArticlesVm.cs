@@ -47,10 +47,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// <param name="node"></param>
         public override void ViewContentInitialize(NodeVm node)
         {
-            // Fields are set directly, so no change notification is raised here. This relies on
-            // the view reading the properties after initialization.
-            m_ListItems = _serviceArticle.GetItems<CArticle>();
-            m_SelectedItem = null;
+            ListItems = _serviceArticle.GetItems<CArticle>();
+            SelectedItem = null;
         }
 
         #endregion

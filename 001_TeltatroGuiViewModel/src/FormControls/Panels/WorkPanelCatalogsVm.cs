@@ -54,8 +54,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         {
             // A separate service instance is used only for this first load.
             CPoolCatalogs pool = new CPoolCatalogs();
-            _ListItems = pool.GetItems<CCatalog>();
-            _SelectedItem = null;
+            ListItems = pool.GetItems<CCatalog>();
+            SelectedItem = null;
         }
 
         #endregion

@@ -25,7 +25,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         public override void ViewContentInitialize(NodeVm node)
         {
             ListItemsCount                          = string.Empty;
-            _ControlFileManagerVm                   = new FilesManagerVm();
+            ControlFileManagerVm                    = new FilesManagerVm();
         }
 
         /// <summary>

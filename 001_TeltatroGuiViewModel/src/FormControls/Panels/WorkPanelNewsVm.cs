@@ -56,8 +56,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         {
             // A separate service instance is used only for this first load.
             CPoolNews pool = new CPoolNews();
-            _ListItems = pool.GetItems<CNews>();
-            _SelectedItem = null;
+            ListItems = pool.GetItems<CNews>();
+            SelectedItem = null;
         }
 
         #endregion

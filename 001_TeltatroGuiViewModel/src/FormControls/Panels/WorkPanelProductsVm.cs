@@ -29,8 +29,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         public override void ViewContentInitialize(NodeVm node)
         {
-            m_ListItems                                     = _serviceProducts.GetItems<CProduct>();
-            m_SelectedItem                                  = null;
+            ListItems                                       = _serviceProducts.GetItems<CProduct>();
+            SelectedItem                                    = null;
         }
 
         public List<CProduct> ListItems

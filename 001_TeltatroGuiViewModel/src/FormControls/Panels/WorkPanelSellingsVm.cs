@@ -30,8 +30,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         public override void ViewContentInitialize(NodeVm node)
         {
-            _listItems                                      = _serviceSellings.GetItems<CSelling>();
-            _selectedItem                                   = null;
+            ListItems                                       = _serviceSellings.GetItems<CSelling>();
+            SelectedItem                                    = null;
         }
 
         public List<CSelling>? ListItems

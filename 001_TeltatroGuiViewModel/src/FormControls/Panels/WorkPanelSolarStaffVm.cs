@@ -29,8 +29,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         public override void ViewContentInitialize(NodeVm node)
         {
             CPoolCatalogs   serviceCatalog  = new CPoolCatalogs();
-            _ListItems                      = serviceCatalog.GetItems<CCatalog>();
-            _SelectedItem                   = null;
+            ListItems                       = serviceCatalog.GetItems<CCatalog>();
+            SelectedItem                    = null;
         }
 
         public List<CCatalog>? ListItems

@@ -46,11 +46,9 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// <param name="node"></param>
         public override void ViewContentInitialize(NodeVm node)
         {
-            // Fields are set without change notification; the view is expected to read them after
-            // initialization.
             CPoolUsers pool = new CPoolUsers();
-            m_ListItems = pool.GetItems<CUser>();
-            m_SelectedItem = null;
+            ListItems = pool.GetItems<CUser>();
+            SelectedItem = null;
         }
         #endregion
 

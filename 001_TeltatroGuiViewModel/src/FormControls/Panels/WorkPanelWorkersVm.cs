@@ -52,8 +52,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         {
             // A separate service instance is used only for this first load.
             CPoolWorkers pool = new CPoolWorkers();
-            _ListItems = pool.GetItems<CWorker>();
-            _SelectedItem = null;
+            ListItems = pool.GetItems<CWorker>();
+            SelectedItem = null;
         }
 
         #endregion

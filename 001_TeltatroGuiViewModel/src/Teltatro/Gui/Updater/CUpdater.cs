@@ -19,7 +19,7 @@ namespace Teltatro.Gui.Updater
 
         private void CheckForUpdate(Boolean force)
         {
-            AutoUpdater.SetOwner(this);
+            AutoUpdater.SetOwner(System.Windows.Application.Current.MainWindow);
             AutoUpdater.TopMost = true;
             AutoUpdater.Icon = Resources.update;
             AutoUpdater.ShowSkipButton = false;
@@ -28,10 +28,15 @@ namespace Teltatro.Gui.Updater
                 AutoUpdater.Mandatory = true;
                 AutoUpdater.UpdateMode = Mode.Forced;
             }
+            else
+            {
+                AutoUpdater.Mandatory = false;
+                AutoUpdater.UpdateMode = Mode.Normal;
+            }
 
             AutoUpdater.ExecutablePath = Assembly.GetExecutingAssembly().GetName().Name + ".exe";
 
-            AutoUpdater.Start("http://updates.example/TeltatroUpdate/AutoUpdater.xml");
+            AutoUpdater.Start("https://updates.example/TeltatroUpdate/AutoUpdater.xml");
         }
     }
 }
