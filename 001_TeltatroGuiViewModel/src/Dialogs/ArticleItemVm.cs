@@ -147,7 +147,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 // Only the product link and the fields bound to SelectedArticle are saved. The
                 // brand is shown but never written back. With no product selected the stored
@@ -161,7 +161,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             }
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(SelectedArticle.ISBN))
             {

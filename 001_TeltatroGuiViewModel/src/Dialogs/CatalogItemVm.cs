@@ -175,7 +175,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 if (_ServiceCatalog.UpdateItem<CCatalog>(SelectedItem))
                 {
@@ -216,7 +216,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             SelectedItemImage = _ServiceFiles.GetItemById<CFile>(index);
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(SelectedItem.Caption))
             {

@@ -122,7 +122,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
         /// without OK leaves the stored file untouched.
         /// </summary>
         private void OkExecute(object obj) {
-            if(CheckPlausie()) {
+            if(CheckPlausibility()) {
                 var data = SelectedItem.Data;
                 SelectedItem.Data = SelectedItemImageCompress;
                 // Backslashes become forward slashes and a leading "/" is forced, e.g. "img\\a"
@@ -145,7 +145,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
         /// <summary>
         /// Only Name and Location are required; empty Data is allowed through.
         /// </summary>
-        private bool CheckPlausie() {
+        private bool CheckPlausibility() {
             if(string.IsNullOrEmpty(SelectedItem.Name)) {
                 MessageBox.Show("Поле 'Name' не может быть пустым", "ошибка", MessageBoxButton.OK, MessageBoxImage.Warning);
                 return false;

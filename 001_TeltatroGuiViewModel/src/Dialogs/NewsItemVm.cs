@@ -79,7 +79,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 // The dialog closes and raises OnCloseWithOk only when the update reports success.
                 // Otherwise the edits stay open.
@@ -91,7 +91,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             }
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(SelectedItem.Caption))
             {

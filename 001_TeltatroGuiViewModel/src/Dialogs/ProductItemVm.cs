@@ -139,7 +139,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         private void OkExecute(object obj)
         {
             // If no brand or catalog was matched or picked, the stored one is kept.
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 SelectedItem.IdBrand = SelectedBrand?.Id ?? SelectedItem.IdBrand;
                 SelectedItem.IdCatalog = SelectedCatalog?.Id ?? SelectedItem.IdCatalog;
@@ -153,7 +153,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             }
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(_selectedItem.Name))
             {

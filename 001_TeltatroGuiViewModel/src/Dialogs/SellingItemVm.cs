@@ -87,7 +87,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
 
         private void OkExecute(object obj) {
 
-            if(ChekcPlausie()) {
+            if(CheckPlausibility()) {
                 OnCloseWithOk?.Invoke(this, this.SelectedItem);
                 Close();
             }
@@ -97,7 +97,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         /// <summary>
         /// Always accepts, so OK always closes.
         /// </summary>
-        private bool ChekcPlausie() {
+        private bool CheckPlausibility() {
             
             return true;
         }

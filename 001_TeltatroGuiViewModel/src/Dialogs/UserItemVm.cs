@@ -127,7 +127,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 // The compressed bytes are saved; if the update fails, the original photo is put
                 // back, so a retry compresses it and not the copy.
@@ -143,7 +143,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             }
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(_SelectedItem.Name))
             {

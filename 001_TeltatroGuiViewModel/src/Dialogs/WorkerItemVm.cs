@@ -49,7 +49,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         }
         private void OkExecute(object obj)
         {
-            if (ChekcPlausie())
+            if (CheckPlausibility())
             {
                 // The dialog closes and raises OnCloseWithOk only when the update succeeds.
                 if(new CPoolWorkers().UpdateItem<Shared.CWorker>(SelectedItem))
@@ -60,7 +60,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             }
         }
 
-        private Boolean ChekcPlausie()
+        private Boolean CheckPlausibility()
         {
             if (String.IsNullOrEmpty(m_Item.Name))
             {
