@@ -41,7 +41,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// The getter always returns 0 and the setter stores nothing; assigning only raises a
         /// change notification.
         /// </summary>
-        public double PowerRigsСonsumption
+        public double PowerRigsConsumption
         {
             get { return 0; }
             set

@@ -49,7 +49,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
             }
             // Assigning raises PropertyChanged so the view re-reads the value. The getter always
             // returns 0.
-            PowerRigСonsumption  = 0;
+            PowerRigConsumption  = 0;
         }
 
 
@@ -57,7 +57,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
 
         #region - Внутренние методы  -
 
-        public double PowerRigСonsumption
+        public double PowerRigConsumption
         {
             get
             {
