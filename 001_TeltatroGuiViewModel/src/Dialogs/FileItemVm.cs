@@ -21,12 +21,12 @@ namespace Teltatro.Gui.ViewModel.Dialogs {
         public event EventHandler<object> OnCloseWithOk;
 
         /// <summary>
-        /// newsId is used as a file id. Encoder quality starts at 100 and size factor at 1, so the
-        /// first preview is compressed at full quality and kept at its size factor 1.
+        /// Encoder quality starts at 100 and size factor at 1, so the first preview is compressed at
+        /// full quality and kept at its size factor 1.
         /// </summary>
-        public FileItemVm(int newsId) {
+        public FileItemVm(int fileId) {
             TitleDialog = "Файлы/Архив в базе данных для мобильного приложения";
-            SelectedItem = _serviceFiles.GetItemById<CFile>(newsId);
+            SelectedItem = _serviceFiles.GetItemById<CFile>(fileId);
             ImagingEncoderQuality = 100;
             ImagingSizeQuality = 1;
         }

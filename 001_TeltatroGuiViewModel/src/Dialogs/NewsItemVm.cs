@@ -16,14 +16,14 @@ namespace Teltatro.Gui.ViewModel.Dialogs
 
         public event EventHandler<Object> OnCloseWithOk;
 
-        private CPoolNews _ServiceCatalog;
+        private CPoolNews _ServiceNews;
 
         public NewsItemVm(Int32 newsId)
         {
-            _ServiceCatalog = new CPoolNews();
+            _ServiceNews = new CPoolNews();
             TitleDialog = "Новость в мобильном приложении";
 
-            SelectedItem = _ServiceCatalog.GetItemById<CNews>(newsId);
+            SelectedItem = _ServiceNews.GetItemById<CNews>(newsId);
             // CaptionImage is a file Id as text. Null means no image, and non-numeric text makes
             // Int32.Parse throw.
             if (SelectedItem.CaptionImage != null)
@@ -83,7 +83,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             {
                 // The dialog closes and raises OnCloseWithOk only when the update reports success.
                 // Otherwise the edits stay open.
-                if (_ServiceCatalog.UpdateItem<CNews>(SelectedItem))
+                if (_ServiceNews.UpdateItem<CNews>(SelectedItem))
                 {
                     OnCloseWithOk?.Invoke(this, SelectedItem);
                     Close();

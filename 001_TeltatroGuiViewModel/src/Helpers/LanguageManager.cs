@@ -21,7 +21,7 @@ namespace Teltatro.Gui.ViewModel.Helpers
 
         private const String MContentLanguage = "language";
         public const string MLanguageCodeRu = "ru-RU";
-        public const string MLanguageNotationDe = "Русский";
+        public const string MLanguageNotationRu = "Русский";
 
         #endregion
 
@@ -42,7 +42,7 @@ namespace Teltatro.Gui.ViewModel.Helpers
             return new Dictionary<string, String>()
             {
                 { "uz-UZ", "Uzbek" },
-                { MLanguageCodeRu, MLanguageNotationDe },
+                { MLanguageCodeRu, MLanguageNotationRu },
                 { "en-GB", "English" },
                 { "de-DE", "Deutsch" }
             };

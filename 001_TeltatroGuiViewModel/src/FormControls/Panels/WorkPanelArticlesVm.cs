@@ -112,7 +112,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
                 var subWindowEdit = new WindowsDialogManagerVm(dialogEdit);
                 // The list reloads only when the dialog closes with OK. Cancelling leaves the list
                 // unchanged.
-                dialogEdit.OnCloseWithOk += OnCloseEdithtml;
+                dialogEdit.OnCloseWithOk += OnCloseEdit;
                 subWindowEdit.ShowModal();
             }
         }
@@ -122,7 +122,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="e"></param>
-        private void OnCloseEdithtml(object sender, object e)
+        private void OnCloseEdit(object sender, object e)
         {
             // Reload from the database and clear the selection, because the old selected object is
             // not in the new list.

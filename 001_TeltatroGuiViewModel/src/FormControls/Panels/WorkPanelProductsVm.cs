@@ -77,7 +77,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
                 var itemForm                                = new ProductItemVm(SelectedItem.Id);
                 var windowMsgSplash                         = new WindowsDialogManagerVm(itemForm);
                 // Subscribed before the blocking ShowModal call so the close event is caught.
-                itemForm.OnCloseWithOk                      += OnCloseEdithtml;
+                itemForm.OnCloseWithOk                      += OnCloseEdit;
                 windowMsgSplash.ShowModal();
             }
         }
@@ -85,7 +85,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// Called after a confirmed edit; reloads all products and clears the selection because the
         /// old objects are no longer in the list.
         /// </summary>
-        void OnCloseEdithtml(object? sender, object? e)
+        void OnCloseEdit(object? sender, object? e)
         {
             ListItems                                       = _serviceProducts.GetItems<CProduct>();
             SelectedItem                                    = null;

@@ -113,7 +113,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
                 var dialogEdit = new UserItemVm(SelectedItem.Id); 
                 var subWindowEdit= new WindowsDialogManagerVm(dialogEdit);
                 // The list refreshes only when the dialog is confirmed with OK.
-                dialogEdit.OnCloseWithOk += OnCloseEdithtml;
+                dialogEdit.OnCloseWithOk += OnCloseEdit;
                 subWindowEdit.ShowModal();
             }
    
@@ -126,7 +126,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="e"></param>
-        private void OnCloseEdithtml(object sender, object e)
+        private void OnCloseEdit(object sender, object e)
         {
             // A fresh service instance is created for each reload, since this panel keeps no
             // service field.

@@ -122,7 +122,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
             {
                 var dialogEdit = new WorkerItemVm(_SelectedItem.Id); 
                 var subWindowEdit= new WindowsDialogManagerVm(dialogEdit);
-                dialogEdit.OnCloseWithOk += OnCloseEdithtml;
+                dialogEdit.OnCloseWithOk += OnCloseEdit;
                 subWindowEdit.ShowModal();
             }
         }
@@ -132,7 +132,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="e"></param>
-        private void OnCloseEdithtml(object sender, object e)
+        private void OnCloseEdit(object sender, object e)
         {
             // After an OK close the whole list is reloaded and the selection cleared rather than
             // restored.

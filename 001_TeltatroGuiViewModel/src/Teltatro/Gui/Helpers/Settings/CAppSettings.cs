@@ -27,7 +27,7 @@ namespace Teltatro.Gui.Helpers.Settings
         public CAppSettings Read()
         {
             LanguageCode = LanguageManager.MLanguageCodeRu;
-            LanguageNotation = LanguageManager.MLanguageNotationDe;
+            LanguageNotation = LanguageManager.MLanguageNotationRu;
             if (!File.Exists(_fileName))
                 return this;
 
