@@ -39,16 +39,16 @@ namespace Teltatro.Gui.ViewModel.Dialogs
                 }
             }
 
-            foreach (CBrand d in _brandsList)
+            foreach (CBrand brand in _brandsList)
             {
                 // If no product matched, the loop exits here and SelectedBrand stays null. Because
                 // the check is inside the loop, it runs once per brand.
                 if (SelectProduct == null)
                     return;
 
-                if (d.Id == SelectProduct.IdBrand)
+                if (brand.Id == SelectProduct.IdBrand)
                 {
-                    SelectedBrand = d;
+                    SelectedBrand = brand;
                 }
             }
 

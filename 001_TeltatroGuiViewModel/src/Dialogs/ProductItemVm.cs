@@ -30,23 +30,23 @@ namespace Teltatro.Gui.ViewModel.Dialogs
             // Matching is by Id, so SelectedBrand becomes an instance from BrandsList, which a
             // combo box needs to show it as selected. If no brand matches, SelectedBrand stays
             // null.
-            foreach (CBrand d in _brandsList)
+            foreach (CBrand brand in _brandsList)
             {
-                if (d.Id == _selectedItem.IdBrand)
+                if (brand.Id == _selectedItem.IdBrand)
                 {
-                    SelectedBrand = d;
+                    SelectedBrand = brand;
                 }
             }
 
             CatalogsList = new CPoolCatalogs().GetItems<CCatalog>();
-            foreach (CCatalog d in _catalogsList)
+            foreach (CCatalog catalog in _catalogsList)
             {
-                if (d.Id == _selectedItem.IdCatalog)
+                if (catalog.Id == _selectedItem.IdCatalog)
                 {
                     // The SelectedCatalog setter already loads the preview while _selectedCatalog
                     // is still null. The following call then sees the same Id and loads nothing.
-                    SelectedCatalog = d;
-                    ViewCatalogImage(d);
+                    SelectedCatalog = catalog;
+                    ViewCatalogImage(catalog);
                 }
             }
         }

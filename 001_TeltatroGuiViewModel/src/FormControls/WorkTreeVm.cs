@@ -18,21 +18,21 @@ namespace Teltatro.Gui.ViewModel.FormControls
         /// Root collection bound by the tree view; replaced as a whole on each refresh so the
         /// binding sees a new object.
         /// </summary>
-        private NodeAvailableVm?                    m_mNetworkAvailable;
+        private NodeAvailableVm?                    m_NetworkAvailable;
 
         public WorkTreeVm(WorkManagementVm parentContent)
         {
             m_parentContent                         = parentContent;
 
-            m_mNetworkAvailable                     = new NodeAvailableVm();
+            m_NetworkAvailable                      = new NodeAvailableVm();
         }
 
         public NodeAvailableVm? NetworkAvailable
         {
-            get { return m_mNetworkAvailable; }
+            get { return m_NetworkAvailable; }
             set
             {
-                m_mNetworkAvailable                 = value;
+                m_NetworkAvailable                  = value;
                 OnPropertyChanged("NetworkAvailable");
             }
         }
@@ -48,10 +48,10 @@ namespace Teltatro.Gui.ViewModel.FormControls
             // rather than merged with the new ones.
             NetworkAvailable                            = new NodeAvailableVm();
 
-            var nodeOne                                 = new NodeMainVm(this);
+            var nodeMain                                = new NodeMainVm(this);
             // Every node, parent or child, must subscribe to OnSelectedNodeWork; a node added
             // without it shows in the tree but never opens a panel.
-            nodeOne.OnSelectedNode                      += OnSelectedNodeWork;
+            nodeMain.OnSelectedNode                     += OnSelectedNodeWork;
 
             // Branches are appended in this order, so admin, mobile, trade and finance always
             // appear in that sequence under the main node.
@@ -64,7 +64,7 @@ namespace Teltatro.Gui.ViewModel.FormControls
                 nodeWorkers.OnSelectedNode                  += OnSelectedNodeWork;
                 nodeAdmin.ChildNodes.Add(nodeWorkers);
 
-                nodeOne.ChildNodes.Add(nodeAdmin);
+                nodeMain.ChildNodes.Add(nodeAdmin);
             }
             if (Globals.GDeclare.GWorkerLogined.RoleMobile)
             {
@@ -87,7 +87,7 @@ namespace Teltatro.Gui.ViewModel.FormControls
                 nodeMobileCatalogs.OnSelectedNode   += OnSelectedNodeWork;
                 nodeMobile.ChildNodes.Add(nodeMobileCatalogs);
 
-                nodeOne.ChildNodes.Add(nodeMobile);
+                nodeMain.ChildNodes.Add(nodeMobile);
             }
 
             if (Globals.GDeclare.GWorkerLogined.RoleSelling)
@@ -107,7 +107,7 @@ namespace Teltatro.Gui.ViewModel.FormControls
                 nodeTradeSellings.OnSelectedNode    += OnSelectedNodeWork;
                 nodeTrade.ChildNodes.Add(nodeTradeSellings);
 
-                nodeOne.ChildNodes.Add(nodeTrade);
+                nodeMain.ChildNodes.Add(nodeTrade);
             }
 
             if (Globals.GDeclare.GWorkerLogined.RoleFinance)
@@ -119,14 +119,14 @@ namespace Teltatro.Gui.ViewModel.FormControls
                 nodeFinanceStaff.OnSelectedNode     += OnSelectedNodeWork;
                 nodeFinance.ChildNodes.Add(nodeFinanceStaff);
 
-                nodeOne.ChildNodes.Add(nodeFinance);
+                nodeMain.ChildNodes.Add(nodeFinance);
             }
 
             // The root starts expanded so the role branches are visible without a click.
-            nodeOne.IsExpanded                          = true;
+            nodeMain.IsExpanded                         = true;
             // Added last, after all children are attached, so the bound collection receives a
             // complete tree in one change.
-            NetworkAvailable.Nodes.Add(nodeOne);
+            NetworkAvailable.Nodes.Add(nodeMain);
         }
 
         /// <summary>

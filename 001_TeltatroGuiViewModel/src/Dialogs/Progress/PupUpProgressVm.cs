@@ -20,8 +20,8 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Progress
 
         #region Fields
 
-        private readonly ETProgressType _mTType;
-        private CircleProgressVm _mVProgressCircleViewModel;
+        private readonly ETProgressType _mProgressType;
+        private CircleProgressVm _mProgressCircleViewModel;
         private int _textProgressMax;
         private int _textProgressValue;
         private string _textProgressText;
@@ -45,9 +45,9 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Progress
         {
             try
             {
-                _mTType = type;
+                _mProgressType = type;
 
-                switch (_mTType)
+                switch (_mProgressType)
                 {
                     case ETProgressType.Solid:
                         ProgressCircleViewModel = new CircleProgressSolidVm();
@@ -80,10 +80,10 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Progress
 
         public CircleProgressVm ProgressCircleViewModel
         {
-            get => _mVProgressCircleViewModel;
+            get => _mProgressCircleViewModel;
             set
             {
-                _mVProgressCircleViewModel = value;
+                _mProgressCircleViewModel = value;
                 OnPropertyChanged("ProgressCircleViewModel");
             }
         }

@@ -15,8 +15,8 @@ using System.Windows.Input;
 
 namespace Teltatro.Gui.ViewModel.FormControls.Files {
     /// <summary>
-    /// Folder tree over stored files. Folders exist only as the Location strings of files; _harch
-    /// maps each full path, such as "/a/b", to its tree node.
+    /// Folder tree over stored files. Folders exist only as the Location strings of files;
+    /// _nodesByPath maps each full path, such as "/a/b", to its tree node.
     /// </summary>
     public class FilesManagerVm : SteuerElementBase {
 
@@ -39,18 +39,18 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
 
             switch(SelectedTabIndex) {
                 case 0:
-                    var sn = SelectedNode;
+                    var previousNode = SelectedNode;
                     InitJsonView();
-                    if(sn != null) {
-                        var path = sn.LocationParent;
+                    if(previousNode != null) {
+                        var path = previousNode.LocationParent;
                         // A top-level folder's parent is empty, which maps to the root as in
                         // CheckParentPath; so does a parent that is gone from the rebuilt tree.
-                        if(path == string.Empty || !_harch.ContainsKey(path))
+                        if(path == string.Empty || !_nodesByPath.ContainsKey(path))
                             path = "/";
-                        if(_harch.ContainsKey(sn.Location)) {
-                            OnSelectedNodeWork(_harch[sn.Location]);
+                        if(_nodesByPath.ContainsKey(previousNode.Location)) {
+                            OnSelectedNodeWork(_nodesByPath[previousNode.Location]);
                         } else {
-                            OnSelectedNodeWork(_harch[path]);
+                            OnSelectedNodeWork(_nodesByPath[path]);
                         }
                     }
                     break;
@@ -157,9 +157,9 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
             get => _SelectedNode;
             set {
                 _SelectedNode = value;
-                _harch[_SelectedNode.Location].OnSelectedNode -= OnSelectedNodeWork;
-                _harch[_SelectedNode.Location].IsSelected = true;
-                _harch[_SelectedNode.Location].OnSelectedNode += OnSelectedNodeWork;
+                _nodesByPath[_SelectedNode.Location].OnSelectedNode -= OnSelectedNodeWork;
+                _nodesByPath[_SelectedNode.Location].IsSelected = true;
+                _nodesByPath[_SelectedNode.Location].OnSelectedNode += OnSelectedNodeWork;
                 OnPropertyChanged(nameof(SelectedNode));
             }
         }
@@ -168,12 +168,12 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
 
         #region nodeMetods
 
-        private Dictionary<string, JsonTVNode> _harch = null;
+        private Dictionary<string, JsonTVNode> _nodesByPath = null;
 
         /// <summary>
         /// The root "/" is created first, since CheckParentPath attaches top-level folders under
-        /// it. Count suffixes need every counted location to be present in _harch, or the indexer
-        /// throws.
+        /// it. Count suffixes need every counted location to be present in _nodesByPath, or the
+        /// indexer throws.
         /// </summary>
         private void InitJsonView() {
             JsonTVNode root = new JsonTVNode("/");
@@ -184,19 +184,19 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
             root.EventMenuDirAdd += OnEventMenuDirAdd;
             root.EventMenuFilesAdd += OnEventMenuFilesAdd;
             root.Location = "/";
-            _harch = new Dictionary<string, JsonTVNode>() { { "/", root } };
+            _nodesByPath = new Dictionary<string, JsonTVNode>() { { "/", root } };
 
             foreach(var item in _ListItems) {
                 CheckParentPath(item.Location);
             }
 
             foreach(var item in _serviceFiles.LocationsCounts()) {
-                _harch[item.Key].Caption += $" ({item.Value})";
+                _nodesByPath[item.Key].Caption += $" ({item.Value})";
             }
 
-            _harch["/"].IsExpanded = true;
+            _nodesByPath["/"].IsExpanded = true;
 
-            NodeAvailable = new ObservableCollection<NodeVm>() { _harch["/"] };
+            NodeAvailable = new ObservableCollection<NodeVm>() { _nodesByPath["/"] };
         }
 
         /// <summary>
@@ -205,14 +205,14 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         /// and then "/b" under "/a".
         /// </summary>
         private JsonTVNode CheckParentPath(string path) {
-            string[] pPath = path.Split('/');
+            string[] segments = path.Split('/');
 
-            if(_harch.ContainsKey(path)) {
-                return _harch[path];
+            if(_nodesByPath.ContainsKey(path)) {
+                return _nodesByPath[path];
             }
 
             // A trailing slash leaves an empty last segment, so the node is captioned "unknown".
-            string name = pPath[pPath.Length - 1];
+            string name = segments[segments.Length - 1];
             if(string.IsNullOrEmpty(name))
                 name = "unknown";
 
@@ -225,20 +225,20 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
             newNode.EventMenuDirRename += OnEventMenuDirRename;
             newNode.EventMenuFilesAdd += OnEventMenuFilesAdd;
 
-            _harch.Add(path, newNode);
-            JsonTVNode result = _harch[path];
+            _nodesByPath.Add(path, newNode);
+            JsonTVNode result = _nodesByPath[path];
 
-            string parentPath = GenNewParent(pPath);
+            string parentPath = GenNewParent(segments);
             // A top-level path like "/a" yields an empty parent, which maps to the root.
             if (parentPath == string.Empty)
                 parentPath = "/";
 
-            if(_harch.ContainsKey(parentPath)) {
-                _harch[parentPath].ChildNodes.Add(newNode);
+            if(_nodesByPath.ContainsKey(parentPath)) {
+                _nodesByPath[parentPath].ChildNodes.Add(newNode);
             } else {
-                JsonTVNode brotherNode = CheckParentPath(parentPath);
-                if (brotherNode != null)
-                    brotherNode.ChildNodes.Add(result);
+                JsonTVNode parentNode = CheckParentPath(parentPath);
+                if (parentNode != null)
+                    parentNode.ChildNodes.Add(result);
             }
 
             result.IsExpanded = true;
@@ -249,10 +249,10 @@ namespace Teltatro.Gui.ViewModel.FormControls.Files {
         /// Skips the element before the first "/" and the last segment: ["", "a", "b", "c"] gives
         /// "/a/b".
         /// </summary>
-        private string GenNewParent(string[] pPath) {
+        private string GenNewParent(string[] segments) {
             string result = string.Empty;
-            for(int i = 1; i < pPath.Length - 1; i++) {
-                result += $"/{pPath[i]}";
+            for(int i = 1; i < segments.Length - 1; i++) {
+                result += $"/{segments[i]}";
             }
             return result;
         }

@@ -34,9 +34,9 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         {
             // The node must be a NodeMobileVm. Its network address selects the server node that is
             // queried.
-            NodeMobileVm nodeR = (NodeMobileVm)node;
+            NodeMobileVm nodeMobile = (NodeMobileVm)node;
             ServerExecuterCommand command = new ServerExecuterCommand(NodeType.PanelRig);
-            command.Compositer.NetworkAddress = nodeR.NetworkAddress;
+            command.Compositer.NetworkAddress = nodeMobile.NetworkAddress;
 
             // The request carries one parameter, TYP with value GPU.
             command.Compositer.AddParameter("TYP", "GPU");
