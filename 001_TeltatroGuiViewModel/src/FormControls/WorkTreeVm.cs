@@ -240,8 +240,7 @@ namespace Teltatro.Gui.ViewModel.FormControls
             }
             else
             {
-                var workPanelEmpty                      = new Panels.WorkPanelVm(m_parentContent);
-                m_parentContent.WorkPanelContent        = workPanelEmpty;
+                m_parentContent.WorkPanelContent        = new Panels.WorkPanelVm(m_parentContent);
 
             }
 

@@ -57,13 +57,6 @@ namespace Teltatro.Gui.ViewModel.Helpers
         {
             if(String.IsNullOrEmpty(theme))
             {
-                try
-                {
-                    var ttt = Application.Current.Resources;
-                }
-                catch (Exception ex)
-                {
-                }
                 theme = ThemeManager.MThemeCode;
             }
             foreach (var resource in GetThemesResources(theme))

@@ -90,7 +90,7 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         /// </summary>
         void OnCloseEdit(object? sender, object? e)
         {
-            int selectFindId                = (int)SelectedItem!.Id;
+            int selectFindId                = SelectedItem!.Id;
             ListItems                       = _serviceCatalog.GetItems<CCatalog>();
             foreach (var selectItem in ListItems)
             {

@@ -12,7 +12,7 @@ namespace Teltatro.Gui.Helpers
 
         public static double SizeSuffix(this Int64 value, SizeUnits unit)
         {
-            return (value / (double)Math.Pow(1024, (Int64)unit));
+            return (value / Math.Pow(1024, (Int64)unit));
         }
 
         public static string GetFileSizeVisibility(byte[] data, ref Visibility selectedFileWarning, int limit = 500)
