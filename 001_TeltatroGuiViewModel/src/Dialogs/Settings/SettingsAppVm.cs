@@ -38,8 +38,8 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Settings
             {
                 if (value.Key == null)
                 {
-                    LanguageManager.ChangeLanguage("ru-RU", "Русский");
-                    _selectedLanguage = new KeyValuePair<string, string>("ru-RU", "Русский");
+                    LanguageManager.ChangeLanguage(LanguageManager.MLanguageCodeRu, LanguageManager.MLanguageNotationRu);
+                    _selectedLanguage = new KeyValuePair<string, string>(LanguageManager.MLanguageCodeRu, LanguageManager.MLanguageNotationRu);
                 }
                 else
                 {
@@ -59,7 +59,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Settings
                 if (value.Key == null)
                 {
                     ThemeManager.ChangeTheme(Application.Current.Resources, null);
-                    _selectedTheme = new KeyValuePair<string, string>("TeltatroGray", "TeltatroGray");
+                    _selectedTheme = new KeyValuePair<string, string>(ThemeManager.MThemeCode, ThemeManager.MThemeCode);
                 }
                 else
                 {

@@ -86,7 +86,7 @@ namespace Teltatro.Gui.ViewModel.Dialogs.Settings
 
             if (_settings.LanguageCode == null)
             {
-                _settings.LanguageCode = "ru-RU";
+                _settings.LanguageCode = LanguageManager.MLanguageCodeRu;
             }
 
             var lngsResult = LanguageManager.GetLanguages();
