@@ -66,7 +66,7 @@ namespace Teltatro.Gui.ViewModel.FormControls
 
         private void OnStartAboutExecute(object obj)
         {
-            // ShowModal presumably blocks until the dialog closes; the dialog gets WorkManagement
+            // ShowModal blocks until the dialog closes; the dialog gets WorkManagement
             // of the main window.
             var win = new WindowsDialogManagerVm(new AboutVm(_parentContent.WorkManagement));
             win.ShowModal();

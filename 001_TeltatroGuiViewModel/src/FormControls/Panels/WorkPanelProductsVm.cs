@@ -25,7 +25,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
 
         /// <summary>
-        /// Sets backing fields without raising change notifications.
+        /// Reloads the list and clears the selection through the properties, so the view is
+        /// notified of both.
         /// </summary>
         public override void ViewContentInitialize(NodeVm node)
         {

@@ -25,8 +25,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
 
         /// <summary>
-        /// Backing fields are set directly, so no change notification is raised during
-        /// initialization.
+        /// Reloads the list and clears the selection through the properties, so the view is
+        /// notified of both.
         /// </summary>
         public override void ViewContentInitialize(NodeVm node)
         {

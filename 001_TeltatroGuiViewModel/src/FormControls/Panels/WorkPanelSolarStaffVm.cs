@@ -23,8 +23,8 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
         }
 
         /// <summary>
-        /// Fills the backing fields directly, so no ListItems or SelectedItem change notification
-        /// is raised here.
+        /// Reloads the list and clears the selection through the properties, so the view is
+        /// notified of both.
         /// </summary>
         public override void ViewContentInitialize(NodeVm node)
         {
