@@ -43,7 +43,7 @@ namespace Teltatro.Tests
             .Select(i => (int)i.GetType().GetProperty("Id").GetValue(i)).ToList();
 
         [Fact]
-        public void G3_TreeHoldsTheBranchesOfTheWorkersRolesAndRefreshRebuildsIt()
+        public void TreeHoldsTheBranchesOfTheWorkersRolesAndRefreshRebuildsIt()
         {
             var main = Main(mobile: false, finance: false);
             var root = (NodeMainVm)Root(main);
@@ -55,13 +55,13 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void G4_SelectingANodeOpensItsPanelWithItsData()
+        public void SelectingANodeOpensItsPanelWithItsData()
         {
-            int user = SqlServerFixture.Insert("tblUsers", "Login,Name,Enable", "g4", "Ivan", true);
+            int user = SqlServerFixture.Insert("tblUsers", "Login,Name,Enable", "ivan", "Ivan", true);
             var main = Main();
             All(Root(main)).OfType<NodeUsersVm>().Single().IsSelected = true;
             var users = Assert.IsType<WorkPanelUsersVm>(main.WorkManagement.WorkPanelContent);
-            Assert.Contains(users.ListItems, u => u.Id == user && u.Login == "g4");
+            Assert.Contains(users.ListItems, u => u.Id == user && u.Login == "ivan");
 
             All(Root(main)).OfType<NodeNewsVm>().Single().IsSelected = true;
             Assert.NotNull(Assert.IsType<WorkPanelNewsVm>(main.WorkManagement.WorkPanelContent).ListItems);
@@ -76,7 +76,7 @@ namespace Teltatro.Tests
         [InlineData(typeof(WorkPanelSolarStaffVm))]
         [InlineData(typeof(WorkPanelUsersVm))]
         [InlineData(typeof(WorkPanelWorkersVm))]
-        public void G4_ReselectingANodeReloadsItsKeptPanelInTheView(Type type)
+        public void ReselectingANodeReloadsItsKeptPanelInTheView(Type type)
         {
             var panel = (WorkPanelVm)Activator.CreateInstance(type, Main().WorkManagement);
             var changed = new List<string>();
@@ -91,7 +91,7 @@ namespace Teltatro.Tests
         [InlineData(typeof(WorkPanelCatalogsVm), "ItemAddCommand")]
         [InlineData(typeof(WorkPanelArticlesVm), "ItemAddCommand")]
         [InlineData(typeof(WorkPanelProductsVm), "ItemAddCommand")]
-        public void G10_G13_G14_G15_G16_AddStoresARowThatThePanelListsThen(Type type, string command)
+        public void AddStoresARowThatThePanelListsThen(Type type, string command)
         {
             var panel = (WorkPanelVm)Activator.CreateInstance(type, Main().WorkManagement);
             panel.ViewContentInitialize(null);
@@ -103,7 +103,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void G7_LanguageSwitchGivesTheMenuTextsOfTheLanguageFile()
+        public void LanguageSwitchGivesTheMenuTextsOfTheLanguageFile()
         {
             var root = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(root, "Teltatro.sln")))
