@@ -211,9 +211,9 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         /// </summary>
         private void OnCloseSelectedFiles(object sender, Object e)
         {
-            Int32 index = (e as CFile).Id;
-            SelectedItem.CaptionImage = index.ToString();
-            SelectedItemImage = _ServiceFiles.GetItemById<CFile>(index);
+            Int32 fileId = (e as CFile).Id;
+            SelectedItem.CaptionImage = fileId.ToString();
+            SelectedItemImage = _ServiceFiles.GetItemById<CFile>(fileId);
         }
 
         private Boolean CheckPlausibility()
@@ -329,10 +329,10 @@ namespace Teltatro.Gui.ViewModel.Dialogs
 
         private void OnCloseSelectedFilesToList(object sender, Object e)
         {
-            Int32 index = (e as CFile).Id;
+            Int32 fileId = (e as CFile).Id;
             // Appends the new Id with a comma only when the list is not empty, so "" becomes "5"
             // and "3" becomes "3,5". An Id that is already present is added again.
-            SelectedItem.Images += String.IsNullOrEmpty(SelectedItem.Images) ? String.Format("{0}", index) : String.Format(",{0}", index);
+            SelectedItem.Images += String.IsNullOrEmpty(SelectedItem.Images) ? String.Format("{0}", fileId) : String.Format(",{0}", fileId);
             RefreshImagesList();
         }
         #endregion

@@ -180,10 +180,10 @@ namespace Teltatro.Gui.ViewModel.Dialogs
         /// </summary>
         private void OnCloseSelectedFiles(object sender, Object e)
         {
-            Int32 index = (e as CFile).Id;
+            Int32 fileId = (e as CFile).Id;
 
-            SelectedItem.CaptionImage = index.ToString();
-            SelectedItemImage = new CPoolFiles().GetItemById<CFile>(index);
+            SelectedItem.CaptionImage = fileId.ToString();
+            SelectedItemImage = new CPoolFiles().GetItemById<CFile>(fileId);
         }
         #endregion
 

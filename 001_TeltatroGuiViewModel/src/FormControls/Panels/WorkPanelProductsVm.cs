@@ -76,10 +76,10 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
             if (SelectedItem != null)
             {
                 var itemForm                                = new ProductItemVm(SelectedItem.Id);
-                var windowMsgSplash                         = new WindowsDialogManagerVm(itemForm);
+                var windowItemForm                          = new WindowsDialogManagerVm(itemForm);
                 // Subscribed before the blocking ShowModal call so the close event is caught.
                 itemForm.OnCloseWithOk                      += OnCloseEdit;
-                windowMsgSplash.ShowModal();
+                windowItemForm.ShowModal();
             }
         }
         /// <summary>

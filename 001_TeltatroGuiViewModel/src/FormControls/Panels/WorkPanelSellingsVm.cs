@@ -76,10 +76,10 @@ namespace Teltatro.Gui.ViewModel.FormControls.Panels
             if (_selectedItem != null)
             {
                 var itemForm                                = new SellingItemVm(_selectedItem.Id);
-                var windowMsgSplash                         = new WindowsDialogManagerVm(itemForm);
+                var windowItemForm                          = new WindowsDialogManagerVm(itemForm);
                 // Subscribed before ShowModal, which blocks until the dialog closes.
                 itemForm.OnCloseWithOk                      += OnCloseItemForm;
-                windowMsgSplash.ShowModal();
+                windowItemForm.ShowModal();
             }
         }
         /// <summary>
