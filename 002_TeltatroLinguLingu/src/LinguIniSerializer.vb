@@ -34,142 +34,142 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
     Public Function ToStream(Language As LinguLanguage, Dictionary As LinguDictionary, Stream As Stream) As Exception Implements ILinguSerializer.ToStream
 
         ' Errors are returned, never thrown; Nothing means the stream was written.
-        Dim e As Exception = Nothing
+        Dim Result As Exception = Nothing
 
         If Language Is Nothing Then
-            e = New ArgumentNullException("Language")
+            Result = New ArgumentNullException("Language")
 
         ElseIf Dictionary Is Nothing Then
-            e = New ArgumentNullException("Dictionary")
+            Result = New ArgumentNullException("Dictionary")
 
         ElseIf Stream Is Nothing Then
-            e = New ArgumentNullException("Stream")
+            Result = New ArgumentNullException("Stream")
 
         ElseIf Not Stream.CanWrite Then
-            e = New Exception("Stream not writable.")
+            Result = New Exception("Stream not writable.")
 
         Else
 
             Try
 
-                Dim ss As New StreamWriter(Stream, Encoding.UTF8)
+                Dim Writer As New StreamWriter(Stream, Encoding.UTF8)
                 ' Sections are sorted and merged ignoring case, so "Main.Form" and "main.form" end
                 ' up in one section under the first spelling seen.
-                Dim ks As New SortedDictionary(Of String, LinguDictionary)(StringComparer.InvariantCultureIgnoreCase)
-                Dim fbFirst As Boolean
-                Dim s As String
+                Dim Sections As New SortedDictionary(Of String, LinguDictionary)(StringComparer.InvariantCultureIgnoreCase)
+                Dim IsFirstSection As Boolean
+                Dim Value As String
 
-                Dim e2 As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = Dictionary.GetEnumerator
+                Dim Entries As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = Dictionary.GetEnumerator
 
-                e2.Reset()
+                Entries.Reset()
 
-                Dim d As LinguDictionary = Nothing
-                Dim fb As Integer
-                Dim g, k As String
+                Dim Section As LinguDictionary = Nothing
+                Dim DotIndex As Integer
+                Dim SectionName, EntryName As String
 
-                While e2.MoveNext
+                While Entries.MoveNext
 
-                    d = Nothing
+                    Section = Nothing
                     ' Keys split at the last dot: "Forms.Main.btnOk" gives section "Forms.Main"
-                    ' and entry "btnOk". Keys with no dot or only a leading dot (fb -1 or 0) are
-                    ' left out of the file.
-                    fb = e2.Current.Key.LastIndexOf("."c)
+                    ' and entry "btnOk". Keys with no dot or only a leading dot (DotIndex -1 or 0)
+                    ' are left out of the file.
+                    DotIndex = Entries.Current.Key.LastIndexOf("."c)
 
-                    If fb > 0 Then
+                    If DotIndex > 0 Then
 
-                        g = e2.Current.Key.Substring(0, fb)
-                        k = e2.Current.Key.Substring(fb + 1)
+                        SectionName = Entries.Current.Key.Substring(0, DotIndex)
+                        EntryName = Entries.Current.Key.Substring(DotIndex + 1)
 
-                        If Not ks.TryGetValue(g, d) Then 'Wenn Gruppe nicht bekannt....
+                        If Not Sections.TryGetValue(SectionName, Section) Then 'Wenn Gruppe nicht bekannt....
                             'Gruppe anlegen...
-                            d = New LinguDictionary
-                            ks.Add(g, d)
+                            Section = New LinguDictionary
+                            Sections.Add(SectionName, Section)
                         End If
 
                         ' Within a section the first value for an entry is kept; later ones are
                         ' dropped silently.
-                        If Not d.ContainsKey(k) Then 'Wenn Key nicht bekannt...
-                            d.Add(k, e2.Current.Value)
+                        If Not Section.ContainsKey(EntryName) Then 'Wenn Key nicht bekannt...
+                            Section.Add(EntryName, Entries.Current.Value)
                         End If
 
                     End If
 
                 End While
 
-                e2.Dispose()
-                e2 = Nothing
+                Entries.Dispose()
+                Entries = Nothing
 
                 ' FromStream skips every section whose name starts with "[#", so these fields are
                 ' never read back as strings.
-                ss.WriteLine("[#Information]")
-                ss.WriteLine(String.Format("SaveDate={0}", Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss")))
-                ss.WriteLine(String.Format("GeneratedBy={0}", Assembly.GetExecutingAssembly.FullName))
-                ss.WriteLine(String.Format("Mnemonic={0}", Language.Mnemonic))
-                ss.WriteLine(String.Format("Notation={0}", Language.Notation))
-                ss.WriteLine(String.Format("Encoding={0}", ss.Encoding.WebName))
-                ss.WriteLine()
+                Writer.WriteLine("[#Information]")
+                Writer.WriteLine(String.Format("SaveDate={0}", Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss")))
+                Writer.WriteLine(String.Format("GeneratedBy={0}", Assembly.GetExecutingAssembly.FullName))
+                Writer.WriteLine(String.Format("Mnemonic={0}", Language.Mnemonic))
+                Writer.WriteLine(String.Format("Notation={0}", Language.Notation))
+                Writer.WriteLine(String.Format("Encoding={0}", Writer.Encoding.WebName))
+                Writer.WriteLine()
 
                 ' Headers and entries are written without a trailing break; each following item
                 ' writes the break before itself, so the file ends without one.
-                fbFirst = True
+                IsFirstSection = True
 
                 'Strings...
-                Dim fe As SortedDictionary(Of String, LinguDictionary).Enumerator = ks.GetEnumerator
+                Dim SectionEnumerator As SortedDictionary(Of String, LinguDictionary).Enumerator = Sections.GetEnumerator
 
-                While fe.MoveNext
+                While SectionEnumerator.MoveNext
 
                     ' Two breaks end the previous entry and leave one blank line before the next
                     ' section.
-                    If Not fbFirst Then
-                        ss.WriteLine()
-                        ss.WriteLine()
+                    If Not IsFirstSection Then
+                        Writer.WriteLine()
+                        Writer.WriteLine()
                     End If
 
-                    ss.Write(String.Format("[{0}]", fe.Current.Key))
+                    Writer.Write(String.Format("[{0}]", SectionEnumerator.Current.Key))
 
-                    fbFirst = False
+                    IsFirstSection = False
 
                     'Strings der Gruppe  anhängen...
-                    Dim fes As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = fe.Current.Value.GetEnumerator
+                    Dim SectionEntries As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = SectionEnumerator.Current.Value.GetEnumerator
 
-                    fes.Reset()
+                    SectionEntries.Reset()
 
-                    While fes.MoveNext
+                    While SectionEntries.MoveNext
 
-                        s = fes.Current.Value.Value
+                        Value = SectionEntries.Current.Value.Value
                         ' CR LF pairs, then lone LF or CR, become the tag; FromStream turns every tag
                         ' back into CR LF.
-                        s = s.Replace(vbCrLf, LineBreakTag).Replace(vbLf, LineBreakTag).Replace(vbCr, LineBreakTag)
+                        Value = Value.Replace(vbCrLf, LineBreakTag).Replace(vbLf, LineBreakTag).Replace(vbCr, LineBreakTag)
 
-                        ' fbFirst is already False here, so every entry starts on a new line below
-                        ' its header.
-                        If Not fbFirst Then
-                            ss.WriteLine()
+                        ' IsFirstSection is already False here, so every entry starts on a new line
+                        ' below its header.
+                        If Not IsFirstSection Then
+                            Writer.WriteLine()
                         End If
 
-                        ss.Write(String.Format("{0}={1}", fes.Current.Key, s))
+                        Writer.Write(String.Format("{0}={1}", SectionEntries.Current.Key, Value))
 
                     End While
 
-                    fes.Dispose()
-                    fes = Nothing
+                    SectionEntries.Dispose()
+                    SectionEntries = Nothing
 
                 End While
 
-                fe.Dispose()
-                fe = Nothing
+                SectionEnumerator.Dispose()
+                SectionEnumerator = Nothing
 
                 ' The writer is flushed but not disposed, since disposing it would close the
                 ' caller's stream.
-                ss.Flush()
+                Writer.Flush()
 
             Catch ex As Exception
-                e = ex
+                Result = ex
             End Try
 
         End If
 
-        Return e
+        Return Result
 
     End Function
 
@@ -181,76 +181,76 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
     ''' <returns>System.Exception if faulted; otherwise Nothing.</returns>
     Public Function FromStream(Language As LinguLanguage, Group As String, Stream As Stream, OverwriteDuplicates As Boolean) As Exception Implements ILinguSerializer.FromStream
 
-        Dim l As New List(Of Exception)
-        Dim e As Exception
-        Dim s As LinguDictionary = Nothing
-        Dim r As StreamReader
-        Dim k, v As String
-        Dim gr As String = Nothing
-        Dim p As Integer = Nothing
-        Dim h As Boolean
+        Dim Errors As New List(Of Exception)
+        Dim Result As Exception
+        Dim Dictionary As LinguDictionary = Nothing
+        Dim Reader As StreamReader
+        Dim Key, Line As String
+        Dim Section As String = Nothing
+        Dim SeparatorIndex As Integer = Nothing
+        Dim SkipSection As Boolean
 
         ' The dictionary for a language is created on first load; later loads of the same language
         ' add to it.
         SyncLock LockObject
-            If Not StringsByLanguage.TryGetValue(Language, s) Then
-                s = New LinguDictionary
-                StringsByLanguage.Add(Language, s)
+            If Not StringsByLanguage.TryGetValue(Language, Dictionary) Then
+                Dictionary = New LinguDictionary
+                StringsByLanguage.Add(Language, Dictionary)
             End If
         End SyncLock
 
         ' The reader is not disposed, so the stream stays open; it reads UTF-8 unless a byte order
         ' mark says otherwise.
-        r = New StreamReader(Stream)
-        v = r.ReadLine
-        h = False
+        Reader = New StreamReader(Stream)
+        Line = Reader.ReadLine
+        SkipSection = False
 
-        Do While v IsNot Nothing
+        Do While Line IsNot Nothing
 
-            If v.StartsWith("[") Then
+            If Line.StartsWith("[") Then
                 ' "[Forms.Main]" becomes "Forms.Main": Trim removes '[' from both ends, then a
                 ' closing ']' is cut off.
-                gr = v.Trim("["c)
-                If String.Equals(gr.Substring(gr.Length - 1, 1), "]") Then gr = gr.Substring(0, gr.Length - 1)
+                Section = Line.Trim("["c)
+                If String.Equals(Section.Substring(Section.Length - 1, 1), "]") Then Section = Section.Substring(0, Section.Length - 1)
                 ' Each section header clears the skip flag; the next check sets it again for "[#"
                 ' sections such as [#Information].
-                h = False
+                SkipSection = False
             End If
 
-            If v.StartsWith("[#") Then
-                h = True
+            If Line.StartsWith("[#") Then
+                SkipSection = True
             End If
 
-            If Not h Then
+            If Not SkipSection Then
 
-                p = v.IndexOf("="c)
+                SeparatorIndex = Line.IndexOf("="c)
 
                 ' Split at the first '=', so values may contain '=': "a=b=c" gives entry "a" with
                 ' value "b=c". Lines without '=' (section headers too) and entries with an empty
                 ' value are skipped.
-                If p <> -1 AndAlso (p + 1) <> v.Length Then
+                If SeparatorIndex <> -1 AndAlso (SeparatorIndex + 1) <> Line.Length Then
 
                     ' Stored as "section.entry", the form ToStream splits at the last dot; entries
                     ' before any section get a leading dot, e.g. ".btnOk".
-                    k = String.Format("{0}.{1}", gr, v.Substring(0, p))
-                    v = v.Substring(p + 1)
+                    Key = String.Format("{0}.{1}", Section, Line.Substring(0, SeparatorIndex))
+                    Line = Line.Substring(SeparatorIndex + 1)
 
                     ' Without overwrite the first value wins and each duplicate is reported, but
                     ' reading continues.
                     If Not OverwriteDuplicates _
-                        AndAlso s.ContainsKey(k) Then
-                        l.Add(New Exception(String.Format("Duplicate key {0} in language {1}.", k, Language.ToString)))
+                        AndAlso Dictionary.ContainsKey(Key) Then
+                        Errors.Add(New Exception(String.Format("Duplicate key {0} in language {1}.", Key, Language.ToString)))
                     Else
 
                         If OverwriteDuplicates _
-                            AndAlso s.ContainsKey(k) Then
-                            s.Remove(k)
+                            AndAlso Dictionary.ContainsKey(Key) Then
+                            Dictionary.Remove(Key)
                         End If
 
-                        v = v.Replace(LineBreakTag, vbCrLf)
+                        Line = Line.Replace(LineBreakTag, vbCrLf)
                         ' The string's Group is the Group argument, not the section name, so
                         ' GetGroupedStringsByLanguage groups loaded strings by load group.
-                        s.Add(k, New LinguString(Group, k, v))
+                        Dictionary.Add(Key, New LinguString(Group, Key, Line))
 
                     End If
 
@@ -258,25 +258,25 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
 
             End If
 
-            v = r.ReadLine
+            Line = Reader.ReadLine
 
         Loop
 
         ' No errors give Nothing, one is returned as is, several are wrapped in a MultiException.
-        Select Case l.Count
+        Select Case Errors.Count
 
             Case 0
-                e = Nothing
+                Result = Nothing
 
             Case 1
-                e = l(0)
+                Result = Errors(0)
 
             Case Else
-                e = New MultiException(l)
+                Result = New MultiException(Errors)
 
         End Select
 
-        Return e
+        Return Result
 
     End Function
 
@@ -287,23 +287,23 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
     ''' <remarks>Use for silent automatic translations.</remarks>
     Public Function ChangeLanguage(Language As LinguLanguage, Optional IgnoreDefaultValues As Boolean = False) As Exception Implements ILinguSerializer.ChangeLanguage
 
-        Dim e As Exception
-        Dim s As LinguDictionary = Nothing
+        Dim Result As Exception
+        Dim Dictionary As LinguDictionary = Nothing
 
         SyncLock LockObject
             ' Matches by Mnemonic ignoring case, so any LinguLanguage with the same mnemonic finds
             ' the loaded strings.
-            Me.StringsByLanguage.TryGetValue(Language, s)
+            Me.StringsByLanguage.TryGetValue(Language, Dictionary)
         End SyncLock
 
         ' Also reached when the Languages setter stored a language whose Strings was Nothing.
-        If s Is Nothing Then
-            e = New Exception("Language not available: " & Language.ToString)
+        If Dictionary Is Nothing Then
+            Result = New Exception("Language not available: " & Language.ToString)
         Else
-            e = Lingu.ChangeLanguage(Language, s, IgnoreDefaultValues)
+            Result = Lingu.ChangeLanguage(Language, Dictionary, IgnoreDefaultValues)
         End If
 
-        Return e
+        Return Result
 
     End Function
 
@@ -312,27 +312,27 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
     Public Property Languages As IList(Of LinguLanguage) Implements ILinguSerializer.Languages
         Get
 
-            Dim r As IList(Of LinguLanguage)
+            Dim Result As IList(Of LinguLanguage)
 
             SyncLock LockObject
 
-                r = New List(Of LinguLanguage)
+                Result = New List(Of LinguLanguage)
 
                 'Aktuell verfügbare Sprachen zurückliefern...
                 'zugleich Sprachen in die aktuellen Dictionaries aktualisieren.
-                Dim e As IEnumerator(Of KeyValuePair(Of LinguLanguage, LinguDictionary)) = StringsByLanguage.GetEnumerator
-                e.Reset()
-                While e.MoveNext
-                    r.Add(e.Current.Key)
+                Dim Enumerator As IEnumerator(Of KeyValuePair(Of LinguLanguage, LinguDictionary)) = StringsByLanguage.GetEnumerator
+                Enumerator.Reset()
+                While Enumerator.MoveNext
+                    Result.Add(Enumerator.Current.Key)
                     ' Relinks each stored key to its dictionary so Strings and StringCount reflect
                     ' the loaded content; the returned objects are these stored keys.
-                    e.Current.Key.Update(e.Current.Value)
+                    Enumerator.Current.Key.Update(Enumerator.Current.Value)
                 End While
-                e.Dispose()
-                e = Nothing
+                Enumerator.Dispose()
+                Enumerator = Nothing
             End SyncLock
 
-            Return r
+            Return Result
 
         End Get
         Set(ByVal Value As IList(Of LinguLanguage))
@@ -343,14 +343,14 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
                     ' All content is replaced; two languages with the same mnemonic in Value make
                     ' Add throw, leaving only those added before it.
                     StringsByLanguage.Clear()
-                    Dim e As IEnumerator(Of LinguLanguage) = Value.GetEnumerator
-                    e.Reset()
-                    While e.MoveNext
-                        StringsByLanguage.Add(e.Current, e.Current.Strings)
-                        e.Current.Update(e.Current.Strings)
+                    Dim Enumerator As IEnumerator(Of LinguLanguage) = Value.GetEnumerator
+                    Enumerator.Reset()
+                    While Enumerator.MoveNext
+                        StringsByLanguage.Add(Enumerator.Current, Enumerator.Current.Strings)
+                        Enumerator.Current.Update(Enumerator.Current.Strings)
                     End While
-                    e.Dispose()
-                    e = Nothing
+                    Enumerator.Dispose()
+                    Enumerator = Nothing
                 End SyncLock
 
             End If
@@ -366,44 +366,44 @@ Public NotInheritable Class LinguIniSerializer : Implements ILinguSerializer
         ' Result stays Nothing whenever an error is returned.
         Result = Nothing
 
-        Dim e As Exception = Nothing
-        Dim g As LinguDictionary = Nothing
+        Dim ReturnValue As Exception = Nothing
+        Dim GroupedStrings As LinguDictionary = Nothing
 
         If Language Is Nothing Then
-            e = New ArgumentNullException("Language")
+            ReturnValue = New ArgumentNullException("Language")
         Else
 
             Result = New SortedDictionary(Of String, LinguDictionary)(StringComparer.InvariantCultureIgnoreCase)
 
-            Dim s As ILinguString
-            Dim d As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = Language.Strings.GetEnumerator
+            Dim Item As ILinguString
+            Dim Enumerator As IEnumerator(Of KeyValuePair(Of String, ILinguString)) = Language.Strings.GetEnumerator
 
-            d.Reset()
+            Enumerator.Reset()
 
-            While d.MoveNext
+            While Enumerator.MoveNext
 
-                s = d.Current.Value
+                Item = Enumerator.Current.Value
 
                 ' Strings with an empty or Nothing Group are skipped.
-                If Not String.IsNullOrEmpty(s.Group) Then
+                If Not String.IsNullOrEmpty(Item.Group) Then
 
-                    If Not Result.TryGetValue(s.Group, g) Then
-                        g = New LinguDictionary
-                        Result.Add(s.Group, g)
+                    If Not Result.TryGetValue(Item.Group, GroupedStrings) Then
+                        GroupedStrings = New LinguDictionary
+                        Result.Add(Item.Group, GroupedStrings)
                     End If
 
-                    g.Add(d.Current.Key, s)
+                    GroupedStrings.Add(Enumerator.Current.Key, Item)
 
                 End If
 
             End While
 
-            d.Dispose()
-            d = Nothing
+            Enumerator.Dispose()
+            Enumerator = Nothing
 
         End If
 
-        Return e
+        Return ReturnValue
 
     End Function
 
