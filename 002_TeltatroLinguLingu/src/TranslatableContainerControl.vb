@@ -35,26 +35,26 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
     ''' <remarks>DO NOT CALL ME MANUALLY!!!</remarks>
     Friend Overrides Function ApplyLanguage(LanguageStringByKey As IDictionary(Of String, String), IgnoreDefaultValues As Boolean) As Exception
 
-        Dim l As New List(Of Exception)
+        Dim Errors As New List(Of Exception)
         ' Byte.MaxValue (255) is the starting recursion budget for nested containers.
-        Dim r As Exception = TranslatableContainerControl.ApplyLanguage(DirectCast(Me.Instance, Control), DirectCast(Me.Instance, Control), RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, Byte.MaxValue)
-        If r IsNot Nothing Then l.Add(r)
+        Dim Result As Exception = TranslatableContainerControl.ApplyLanguage(Me.Instance, Me.Instance, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, Byte.MaxValue)
+        If Result IsNot Nothing Then Errors.Add(Result)
 
         'Eigenen Kram übersetzen...
-        r = TranslatableObject.ApplyLanguage(Me.Instance, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues)
-        If r IsNot Nothing Then l.Add(r)
+        Result = TranslatableObject.ApplyLanguage(Me.Instance, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues)
+        If Result IsNot Nothing Then Errors.Add(Result)
 
         'Ergebnis aufbereiten...
-        Select Case l.Count
+        Select Case Errors.Count
 
             Case 0
                 Return Nothing
 
             Case 1
-                Return l(0)
+                Return Errors(0)
 
             Case Else
-                Return New MultiException(l)
+                Return New MultiException(Errors)
 
         End Select
 
@@ -71,16 +71,16 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
     ''' <remarks>DO NOT CALL ME MANUALLY!!!</remarks>
     Friend Shared Overloads Function ApplyLanguage(Root As Control, Container As Control, RootNamespacePath As String, LanguageStringByKey As IDictionary(Of String, String), IgnoreDefaultValues As Boolean, TimeToLive As Integer) As Exception
 
-        Dim r, tx As Exception
-        Dim lst As New List(Of Exception)
-        Dim c As Control
-        Dim sk As String
-        Dim sl As String = Nothing
-        Dim e As Boolean
-        Dim tc As Boolean
-        Dim ct As Boolean
-        Dim ir As IList(Of Type)
-        Dim at As NotTranslatableAttribute
+        Dim Result, ChildResult As Exception
+        Dim Errors As New List(Of Exception)
+        Dim Child As Control
+        Dim Key As String
+        Dim Translation As String = Nothing
+        Dim Translate As Boolean
+        Dim TranslateChildren As Boolean
+        Dim IsIncluded As Boolean
+        Dim Inclusions As IList(Of Type)
+        Dim Exclusion As NotTranslatableAttribute
 
         Try
 
@@ -89,61 +89,61 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
 
             ' Nothing means every control type is translated; otherwise only types in the list
             ' exactly, not their subclasses.
-            ir = Lingu.ContainerControlInclusions
+            Inclusions = Lingu.ContainerControlInclusions
 
             For i As Integer = 0 To Container.Controls.Count - 1
 
-                c = Container.Controls(i)
-                ct = True
-                e = True
-                tc = True
+                Child = Container.Controls(i)
+                IsIncluded = True
+                Translate = True
+                TranslateChildren = True
 
-                If ir IsNot Nothing AndAlso Not Lingu.ContainerControlInclusions.Contains(c.GetType) Then
-                    ct = False
+                If Inclusions IsNot Nothing AndAlso Not Lingu.ContainerControlInclusions.Contains(Child.GetType) Then
+                    IsIncluded = False
                 End If
 
-                If ct Then
+                If IsIncluded Then
 
                     ' A NotTranslatable attribute on the control's class excludes it; its
                     ' TranslateChildren decides whether children are still visited.
-                    For Each a As Object In c.GetType.GetCustomAttributes(LinguAttribute.Type, True)
-                        at = TryCast(a, NotTranslatableAttribute)
-                        If at IsNot Nothing Then
-                            e = False
-                            tc = at.TranslateChildren
+                    For Each Attribute As Object In Child.GetType.GetCustomAttributes(LinguAttribute.Type, True)
+                        Exclusion = TryCast(Attribute, NotTranslatableAttribute)
+                        If Exclusion IsNot Nothing Then
+                            Translate = False
+                            TranslateChildren = Exclusion.TranslateChildren
                             Exit For
                         End If
                     Next
 
-                    If e Then
+                    If Translate Then
                         ' A NotTranslatable field on the root can still exclude the control and
                         ' override TranslateChildren.
-                        e = IsTranslatableByRoot(Root, c, tc)
+                        Translate = IsTranslatableByRoot(Root, Child, TranslateChildren)
                     End If
 
-                    If e Then
+                    If Translate Then
 
                         'Unique Key erzeugen...
-                        sk = String.Format("{0}.{1}", RootNamespacePath, c.Name)
+                        Key = String.Format("{0}.{1}", RootNamespacePath, Child.Name)
 
                         'Bestimmte Behandlung nach Controltyp...
                         Select Case True
 
-                            Case TypeOf c Is DataGridView
+                            Case TypeOf Child Is DataGridView
 
-                                Dim d As DataGridView = DirectCast(c, DataGridView)
+                                Dim Grid As DataGridView = DirectCast(Child, DataGridView)
                                 Dim col As DataGridViewColumn
 
-                                For j As Integer = 0 To d.Columns.Count - 1
+                                For j As Integer = 0 To Grid.Columns.Count - 1
 
-                                    col = d.Columns(j)
+                                    col = Grid.Columns(j)
 
                                     ' The grid's own Text is left alone; each column header uses
                                     ' key "Root.grid.column", e.g. "MyApp.MainForm.dgv.colName".
-                                    If LanguageStringByKey.TryGetValue(sk & "." & col.Name, sl) Then
-                                        col.HeaderText = sl
+                                    If LanguageStringByKey.TryGetValue(Key & "." & col.Name, Translation) Then
+                                        col.HeaderText = Translation
                                     Else
-                                        lst.Add(New Exception(String.Format("No language string for: {0}", sk & "." & col.Name)))
+                                        Errors.Add(New Exception(String.Format("No language string for: {0}", Key & "." & col.Name)))
                                     End If
 
                                 Next
@@ -153,12 +153,12 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
                             Case Else
 
                                 'String anwenden...
-                                If LanguageStringByKey.TryGetValue(sk, sl) Then
+                                If LanguageStringByKey.TryGetValue(Key, Translation) Then
                                     'Matching language string found...
-                                    c.Text = sl
+                                    Child.Text = Translation
                                 Else
                                     'No language string...
-                                    lst.Add(New Exception(String.Format("No language string for: {0}", sk)))
+                                    Errors.Add(New Exception(String.Format("No language string for: {0}", Key)))
                                 End If
 
                         End Select
@@ -168,16 +168,16 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
                 Else
                     ' Types left out by the inclusion list are not translated themselves, but
                     ' their children are still visited unless a root field says otherwise.
-                    e = IsTranslatableByRoot(Root, c, tc)
+                    Translate = IsTranslatableByRoot(Root, Child, TranslateChildren)
                 End If
 
-                If e OrElse tc Then
+                If Translate OrElse TranslateChildren Then
 
                     If TimeToLive > 0 Then
                         ' Each child gets the budget less one, so siblings do not share it, and
                         ' recursion stops once it reaches 0.
-                        tx = TranslatableContainerControl.ApplyLanguage(Root, c, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, TimeToLive - 1)
-                        If tx IsNot Nothing Then lst.Add(tx)
+                        ChildResult = TranslatableContainerControl.ApplyLanguage(Root, Child, RootNamespacePath, LanguageStringByKey, IgnoreDefaultValues, TimeToLive - 1)
+                        If ChildResult IsNot Nothing Then Errors.Add(ChildResult)
                     End If
 
                 End If
@@ -187,7 +187,7 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
         Catch ex As Exception
             ' An exception ends the walk of this container's remaining controls; it is collected,
             ' not thrown.
-            lst.Add(ex)
+            Errors.Add(ex)
         Finally
             Try
                 Container.ResumeLayout()
@@ -196,20 +196,20 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
             End Try
         End Try
 
-        Select Case lst.Count
+        Select Case Errors.Count
 
             Case 0
-                r = Nothing
+                Result = Nothing
 
             Case 1
-                r = lst(0)
+                Result = Errors(0)
 
             Case Else
-                r = New MultiException(lst)
+                Result = New MultiException(Errors)
 
         End Select
 
-        Return r
+        Return Result
 
     End Function
 
@@ -221,20 +221,20 @@ Friend Class TranslatableContainerControl : Inherits TranslatableBase
     Private Shared Function IsTranslatableByRoot(Root As Control, Control As Control, ByRef TranslateChildren As Boolean) As Boolean
 
         'Vom Root zurückweisen lassen...
-        For Each fi As FieldInfo In Root.GetType.GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+        For Each Field As FieldInfo In Root.GetType.GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
 
             ' Matches a field named like the control or with a leading underscore, the backing
             ' field VB creates for WithEvents variables. GetFields does not return private fields
             ' declared in base classes.
-            If (fi.Name.StartsWith("_") AndAlso String.Equals(fi.Name.Substring(1), Control.Name)) _
-                OrElse String.Equals(fi.Name, Control.Name) Then 'Entsprechendes FeldAttribut herausziehen...
+            If (Field.Name.StartsWith("_") AndAlso String.Equals(Field.Name.Substring(1), Control.Name)) _
+                OrElse String.Equals(Field.Name, Control.Name) Then 'Entsprechendes FeldAttribut herausziehen...
 
-                For Each a As Object In fi.GetCustomAttributes(LinguAttribute.Type, True)
+                For Each Attribute As Object In Field.GetCustomAttributes(LinguAttribute.Type, True)
 
-                    Dim at As NotTranslatableAttribute = TryCast(a, NotTranslatableAttribute)
+                    Dim Exclusion As NotTranslatableAttribute = TryCast(Attribute, NotTranslatableAttribute)
 
-                    If at IsNot Nothing Then
-                        TranslateChildren = at.TranslateChildren
+                    If Exclusion IsNot Nothing Then
+                        TranslateChildren = Exclusion.TranslateChildren
                         ' The first NotTranslatable attribute decides; without one the result is
                         ' True and TranslateChildren keeps its value.
                         Return False
