@@ -102,7 +102,7 @@ Public NotInheritable Class LinguCsvSerializer
 
                 Dim Value As String
                 Dim Base As ILinguString = Nothing
-                Dim BText As String
+                Dim BaseText As String
 
                 If BaseLanguage IsNot Nothing Then
 
@@ -117,20 +117,20 @@ Public NotInheritable Class LinguCsvSerializer
                                 Base = .Current.Value
                             End If
                             Value = .Current.Value.Value
-                            BText = Base.Value
+                            BaseText = Base.Value
 
                             ' Only CR+LF pairs and semicolons are escaped, e.g. "a;b" becomes
                             ' "a<sc>b"; keys go out as is. Keys must not hold ";", and no text
                             ' may hold a lone CR or LF or a literal tag.
                             Value = Value.Replace(vbCrLf, LineBreakTag)
-                            BText = BText.Replace(vbCrLf, LineBreakTag)
+                            BaseText = BaseText.Replace(vbCrLf, LineBreakTag)
                             Value = Value.Replace(";", SemiColonTag)
-                            BText = BText.Replace(";", SemiColonTag)
+                            BaseText = BaseText.Replace(";", SemiColonTag)
 
                             StreamWriter.WriteLine()
                             ' The Key column comes from the ILinguString itself, not from the
                             ' dictionary key.
-                            StreamWriter.Write(String.Format("{0};{1};{2}", .Current.Value.Key, BText, Value))
+                            StreamWriter.Write(String.Format("{0};{1};{2}", .Current.Value.Key, BaseText, Value))
                         Loop
 
                         .Dispose()
@@ -234,8 +234,8 @@ Public NotInheritable Class LinguCsvSerializer
                     ' language. The first text stays; the error is collected and reading
                     ' continues.
                     If (Not OverwriteDuplicates AndAlso Dictionary.ContainsKey(CurrentKey)) Then
-                        Errors.Add(New Exception(CStr(String.Format( _
-                            "Duplicate key {0} in language {1}.", CurrentKey, Language.ToString))))
+                        Errors.Add(New Exception(String.Format( _
+                            "Duplicate key {0} in language {1}.", CurrentKey, Language.ToString)))
                     Else
                         ' With overwriting, the last row for a key wins.
                         If OverwriteDuplicates AndAlso Dictionary.ContainsKey(CurrentKey) Then

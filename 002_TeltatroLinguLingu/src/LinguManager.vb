@@ -208,13 +208,13 @@ Friend NotInheritable Class LinguManager
                 ' Removal waits until enumeration ends, because a List cannot change while it is
                 ' being enumerated.
                 If (UnregisteredInstances.Count > 0) Then
-                    Dim URIEnumerator As List(Of TranslatableBase).Enumerator = UnregisteredInstances.GetEnumerator
-                    Do While URIEnumerator.MoveNext()
-                        Me.RegisteredInstances.Remove(URIEnumerator.Current)
-                        Me.RegistedInstanceByKey.Remove(URIEnumerator.Current.Key)
+                    Dim UnregisteredEnumerator As List(Of TranslatableBase).Enumerator = UnregisteredInstances.GetEnumerator
+                    Do While UnregisteredEnumerator.MoveNext()
+                        Me.RegisteredInstances.Remove(UnregisteredEnumerator.Current)
+                        Me.RegistedInstanceByKey.Remove(UnregisteredEnumerator.Current.Key)
                     Loop
-                    URIEnumerator.Dispose()
-                    URIEnumerator = Nothing
+                    UnregisteredEnumerator.Dispose()
+                    UnregisteredEnumerator = Nothing
                 End If
             End SyncLock
 

@@ -79,7 +79,7 @@ Public Class MultiException
                 For i As Integer = 0 To index
                     Result.AppendLine( _
                         String.Format("InnerException {0}/{1}: {2}", _
-                        CStr(i + 1), CStr(index + 1), .Item(i).ToString))
+                        i + 1, index + 1, .Item(i).ToString))
                 Next
             End With
         Else

@@ -43,9 +43,9 @@ Namespace Global.Teltatro.Lingu.Core.Annotations
     ''' All other constructors chain here. The flags have private setters and are set only in the
     ''' constructor, so an applied attribute's values never change afterwards.
     ''' </summary>
-    Public Sub New(ByVal useKindFlags__1 As ImplicitUseKindFlags, ByVal targetFlags__2 As ImplicitUseTargetFlags)
-        UseKindFlags = useKindFlags__1
-        TargetFlags = targetFlags__2
+    Public Sub New(ByVal useKindFlags As ImplicitUseKindFlags, ByVal targetFlags As ImplicitUseTargetFlags)
+        Me.UseKindFlags = useKindFlags
+        Me.TargetFlags = targetFlags
     End Sub
 
     ''' <summary>
@@ -123,9 +123,9 @@ End Class
     ''' <summary>
     ''' Every constructor ends here, and the values stay fixed after construction.
     ''' </summary>
-    Public Sub New(ByVal useKindFlags__1 As ImplicitUseKindFlags, ByVal targetFlags__2 As ImplicitUseTargetFlags)
-        UseKindFlags = useKindFlags__1
-        TargetFlags = targetFlags__2
+    Public Sub New(ByVal useKindFlags As ImplicitUseKindFlags, ByVal targetFlags As ImplicitUseTargetFlags)
+        Me.UseKindFlags = useKindFlags
+        Me.TargetFlags = targetFlags
     End Sub
 
     ''' <summary>
