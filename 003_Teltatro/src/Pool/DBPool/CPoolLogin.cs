@@ -14,8 +14,6 @@ namespace Teltatro.Pool.DBPool
         {
             try
             {
-                CWorker worker = new CWorker();
-
                 SqlCommand myCommand = new SqlCommand(
                     spCheckLogin, Constants.G_DBPool.SQLConnection)
                 { CommandType = CommandType.Text };

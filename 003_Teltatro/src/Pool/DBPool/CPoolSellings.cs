@@ -42,7 +42,7 @@ namespace Teltatro.Pool.DBPool
             {
                 Shared.CSelling sale = new Shared.CSelling();
 
-                SqlCommand myCommand = new SqlCommand(String.Format(spGetSelling,id), Constants.G_DBPool.SQLConnection)
+                SqlCommand myCommand = new SqlCommand(spGetSelling, Constants.G_DBPool.SQLConnection)
                 {
                     CommandType = CommandType.Text
                 };

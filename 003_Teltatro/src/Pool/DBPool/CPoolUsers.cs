@@ -41,7 +41,7 @@ namespace Teltatro.Pool.DBPool
                                 Login = (string)rdr["Login"],
                                 Email = (string?)(rdr["Email"] == DBNull.Value ? null : rdr["Email"]),
                                 Name = (string?)(rdr["Name"] == DBNull.Value ? null : rdr["Name"]),
-                                SurName = (string?)(rdr["SurName"] == DBNull.Value ? null : (string)rdr["SurName"])
+                                SurName = (string?)(rdr["SurName"] == DBNull.Value ? null : rdr["SurName"])
                             };
 
                             users.Add(_user);
@@ -66,9 +66,7 @@ namespace Teltatro.Pool.DBPool
             try
             {
                 var _user = new Teltatro.Shared.CUser();
-                // String.Format changes nothing here because the query has no format placeholders;
-                // the id is passed only through @ID.
-                var cmd = new SqlCommand(String.Format(spGetUser, id), Constants.G_DBPool.SQLConnection) { CommandType = CommandType.Text };
+                var cmd = new SqlCommand(spGetUser, Constants.G_DBPool.SQLConnection) { CommandType = CommandType.Text };
                 cmd.Parameters.Add("@ID", SqlDbType.Int).Value = id;
 
                 using (SqlDataReader rdr = cmd.ExecuteReader())
@@ -141,7 +139,7 @@ namespace Teltatro.Pool.DBPool
                 cmd.Parameters.Add("@City", SqlDbType.NVarChar).Value = _user.City == null ? (object)DBNull.Value : _user.City;
                 cmd.Parameters.Add("@ActivateTime", SqlDbType.DateTime).Value = _user.ActivateTime == null ? (object)DBNull.Value : _user.ActivateTime;
                 cmd.Parameters.Add("@CreateTime", SqlDbType.DateTime).Value = _user.CreateTime == null ? (object)DBNull.Value : _user.CreateTime;
-                cmd.Parameters.Add("@Enable", SqlDbType.Bit).Value = (bool)_user.Enable;
+                cmd.Parameters.Add("@Enable", SqlDbType.Bit).Value = _user.Enable;
                 // The row count is ignored, so an Id matching no row still returns true.
                 cmd.ExecuteNonQuery();
                 return true;

@@ -82,7 +82,7 @@ namespace Teltatro.Pool.Server
             //trim leading & so it's a valid query string
             var queryString = query.StartsWith("&") ? query.Substring(2) : query;
             query = "?" + queryString;
-            return (query);
+            return query;
         }
     }
 }
