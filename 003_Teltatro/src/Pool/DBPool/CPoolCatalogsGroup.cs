@@ -54,13 +54,13 @@ namespace Teltatro.Pool.DBPool
                         while (reader.Read())
                         {
                             // A NULL Ordering becomes 999.
-                            var newcat = new CCatalogsGroup
+                            var group = new CCatalogsGroup
                             {
                                 Id = (int)reader["Id"],
                                 Name = (string)reader["Name"],
                                 Ordering = (int)(reader["Ordering"] == DBNull.Value ? 999 : reader["Ordering"])
                             };
-                            list.Add(newcat);
+                            list.Add(group);
                         }
                     reader.Close();
                 }

@@ -141,10 +141,10 @@ namespace Teltatro.Pool.DBPool
             {
                 var command = new SqlCommand(spAddedDirectory, Constants.G_DBPool.SQLConnection) { CommandType = CommandType.Text };
                 // An empty location yields "/img", since Split returns one empty element.
-                var vv = location.Split('/');
-                Array.Resize(ref vv, vv.Length + 1);
-                vv[vv.Length - 1] = newname;
-                var newlocation = string.Join("/", vv);
+                var segments = location.Split('/');
+                Array.Resize(ref segments, segments.Length + 1);
+                segments[segments.Length - 1] = newname;
+                var newlocation = string.Join("/", segments);
                 command.Parameters.Add("@pLocationNew", SqlDbType.NVarChar).Value = newlocation;
                 command.ExecuteNonQuery();
                 return true;
@@ -163,9 +163,9 @@ namespace Teltatro.Pool.DBPool
             try
             {
                 var command = new SqlCommand(spRenameDirectory, Constants.G_DBPool.SQLConnection) { CommandType = CommandType.Text };
-                var vv = location.Split('/');
-                vv[vv.Length - 1] = newname;
-                var newlocation = string.Join("/", vv);
+                var segments = location.Split('/');
+                segments[segments.Length - 1] = newname;
+                var newlocation = string.Join("/", segments);
                 command.Parameters.Add("@pLocation", SqlDbType.NVarChar).Value = location;
                 command.Parameters.Add("@pLocationSub", SqlDbType.NVarChar).Value = location + "/";
                 command.Parameters.Add("@pLocationNew", SqlDbType.NVarChar).Value = newlocation;
