@@ -23,7 +23,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P1_DBHelperConnectsWithConstants()
+        public void DBHelperConnectsWithConstants()
         {
             var cnn = new DBHelper().SQLConnection;
             Assert.Equal(ConnectionState.Open, cnn.State);
@@ -31,7 +31,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P1_FailuresReachOnTryErrorAndPoolsReturnDefaults()
+        public void FailuresReachOnTryErrorAndPoolsReturnDefaults()
         {
             var errors = new List<Exception>();
             try
@@ -51,7 +51,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P2_CheckLoginGivesIdDeactivatedOrUnknown()
+        public void CheckLoginGivesIdDeactivatedOrUnknown()
         {
             var pool = new CPoolWorkers();
             int id = Added<CWorker>(pool, w => w.Id);
@@ -67,7 +67,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P3_UsersListGetUpdate()
+        public void UsersListGetUpdate()
         {
             SqlServerFixture.Insert("tblUsers", "Login,Name,Enable", "u3", "Olga", true);
             var pool = new CPoolUsers();
@@ -82,7 +82,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P4_WorkersAddGetUpdateDelete()
+        public void WorkersAddGetUpdateDelete()
         {
             var pool = new CPoolWorkers();
             int id = Added<CWorker>(pool, w => w.Id);
@@ -101,37 +101,37 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P5_FilesAndFolders()
+        public void FilesAndFolders()
         {
             var pool = new CPoolFiles();
-            Assert.True(pool.AddedDirectory("/p5", "outer"));
-            Assert.True(pool.AddedDirectory("/p5/outer", "inner"));
-            Assert.True(pool.AddedDirectory("/p5", "outer2"));
-            Assert.True(pool.AddNewItem(new CFile { Location = "/p5/outer2" }));
-            Assert.True(pool.AddNewItem(new CFile { Location = "/p5/outer/inner" }));
-            var file = pool.GetItemsWithLocation<CFile>("/p5/outer/inner").Single();
+            Assert.True(pool.AddedDirectory("/tree", "outer"));
+            Assert.True(pool.AddedDirectory("/tree/outer", "inner"));
+            Assert.True(pool.AddedDirectory("/tree", "outer2"));
+            Assert.True(pool.AddNewItem(new CFile { Location = "/tree/outer2" }));
+            Assert.True(pool.AddNewItem(new CFile { Location = "/tree/outer/inner" }));
+            var file = pool.GetItemsWithLocation<CFile>("/tree/outer/inner").Single();
             file = pool.GetItemById<CFile>(file.Id);
             file.Extension = "png"; file.Data = new byte[] { 7, 8 };
             Assert.True(pool.UpdateItem(file));
             Assert.True(pool.CopyItem(file));
-            Assert.Equal(2, pool.LocationsCounts()["/p5/outer/inner"]);
-            Assert.False(pool.LocationsCounts().ContainsKey("/p5/outer"));
-            Assert.True(pool.RenameDirectory("/p5/outer", "renamed"));
+            Assert.Equal(2, pool.LocationsCounts()["/tree/outer/inner"]);
+            Assert.False(pool.LocationsCounts().ContainsKey("/tree/outer"));
+            Assert.True(pool.RenameDirectory("/tree/outer", "renamed"));
             var moved = pool.GetItemById<CFile>(file.Id);
-            Assert.Equal(("/p5/renamed/inner", "png"), (moved.Location, moved.Extension));
+            Assert.Equal(("/tree/renamed/inner", "png"), (moved.Location, moved.Extension));
             Assert.Equal(new byte[] { 7, 8 }, moved.Data);
-            Assert.Equal(4, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/p5/renamed")));
+            Assert.Equal(4, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/tree/renamed")));
             Assert.True(pool.DeleteItem(file.Id));
-            Assert.Single(pool.GetItemsWithLocation<CFile>("/p5/renamed/inner"));
-            Assert.True(pool.RenameDirectory("/p5/outer2", "renamed2"));
-            Assert.True(pool.DeleteDirectory("/p5/renamed"));
-            Assert.Equal(2, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/p5")));
-            Assert.True(pool.DeleteDirectory("/p5/renamed2"));
-            Assert.DoesNotContain(pool.GetItems<CFile>(), f => f.Location.StartsWith("/p5"));
+            Assert.Single(pool.GetItemsWithLocation<CFile>("/tree/renamed/inner"));
+            Assert.True(pool.RenameDirectory("/tree/outer2", "renamed2"));
+            Assert.True(pool.DeleteDirectory("/tree/renamed"));
+            Assert.Equal(2, pool.GetItems<CFile>().Count(f => f.Location.StartsWith("/tree")));
+            Assert.True(pool.DeleteDirectory("/tree/renamed2"));
+            Assert.DoesNotContain(pool.GetItems<CFile>(), f => f.Location.StartsWith("/tree"));
         }
 
         [Fact]
-        public void P6_NewsAddUpdateReadDelete()
+        public void NewsAddUpdateReadDelete()
         {
             var pool = new CPoolNews();
             int id = Added<CNews>(pool, n => n.Id);
@@ -146,7 +146,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P6_NewsWithAClearedDateIsSavedAndOpensWithoutIt()
+        public void NewsWithAClearedDateIsSavedAndOpensWithoutIt()
         {
             var pool = new CPoolNews();
             int id = Added<CNews>(pool, n => n.Id);
@@ -159,7 +159,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P7_CatalogsAndCheckProducts()
+        public void CatalogsAndCheckProducts()
         {
             var pool = new CPoolCatalogs();
             int id = Added<CCatalog>(pool, c => c.Id);
@@ -180,20 +180,20 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P8_CatalogGroupsListTheFirstGroup()
+        public void CatalogGroupsListTheFirstGroup()
         {
             Assert.Contains(new CPoolCatalogsGroup().GetItems<CCatalogsGroup>(), g => g.Id == 1 && g.Name != null);
         }
 
         [Fact]
-        public void P9_BrandsList()
+        public void BrandsList()
         {
             int id = SqlServerFixture.Insert("tblBrands", "Name", "Acme");
             Assert.Contains(new CPoolBrands().GetItems<CBrand>(), b => b.Id == id && b.Name == "Acme");
         }
 
         [Fact]
-        public void P10_ProductsWithBrand()
+        public void ProductsWithBrand()
         {
             int brand = SqlServerFixture.Insert("tblBrands", "Name", "Zeta");
             var pool = new CPoolProducts();
@@ -209,7 +209,7 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P11_ArticlesWithProduct()
+        public void ArticlesWithProduct()
         {
             var products = new CPoolProducts();
             int productId = Added<CProduct>(products, p => p.Id);
@@ -227,11 +227,11 @@ namespace Teltatro.Tests
         }
 
         [Fact]
-        public void P12_SalesListAndGet()
+        public void SalesListAndGet()
         {
             int user = SqlServerFixture.Insert("tblUsers", "Login,Name,SurName,Phone,Enable", "u12", "Lena", "Orlova", "+7 1", true);
             int brand = SqlServerFixture.Insert("tblBrands", "Name", "Nord");
-            int file = SqlServerFixture.Insert("tblFiles", "Name,Location,Data", "logo", "/p12", new byte[] { 3 });
+            int file = SqlServerFixture.Insert("tblFiles", "Name,Location,Data", "logo", "/sales", new byte[] { 3 });
             int catalog = SqlServerFixture.Insert("tblCatalogs", "Caption,CaptionImage,IsActive", "Hats", file.ToString(), true);
             int product = SqlServerFixture.Insert("tblProducts", "Name,IdBrand,IdCatalog", "Cap", brand, catalog);
             int article = SqlServerFixture.Insert("tblArticles", "ISBN,IdProduct", "A-12", product);
